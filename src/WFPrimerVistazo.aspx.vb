@@ -661,6 +661,12 @@ Public Class WFPrimerVistazoForm
             Call cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "CargaUsuariosDependientesParaFiltro", Me, MyBody.ID)
         End Try
     End Sub
+    ''' <summary>The chosen employee's tree and counts replace the shown ones, as a refresh does.</summary>
+    Protected Sub SelectFiltroXUsuario_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SelectFiltroXUsuario.SelectedIndexChanged
+        pAux.IdDNIPrimerVistazo = SelectFiltroXUsuario.SelectedValue
+        pAux.pArbolPrimerVistazo.EmpleadoAlt = Nothing
+        Call pRefrescarArbol()
+    End Sub
 
 #End Region
 

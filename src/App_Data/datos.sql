@@ -23,3 +23,50 @@ INSERT INTO REPOSITORIOS_EMPLEADOS (IDREPOSITORIO, DNI) VALUES
     (1, '00000001R'), (2, '00000001R'), (3, '00000001R'),
     (1, '00000002W'), (2, '00000002W'),
     (2, '00000003A');
+
+-- First look. Two employees depend on Ana, so she may look at their trees; the tree's settings.
+INSERT INTO EMPLEADOS (DNI, NOMBRE, APELLIDOS, IDCONTRATO, IDPERSONAL, IDIOMA, SUPERADMINISTRADOR, DNI_RESPONSABLE) VALUES
+    ('00000004G', 'Pedro', 'Martín Gil', 4, 104, 'es', 0, '00000001R'),
+    ('00000005M', 'Beatriz', 'Alonso Ramos', 5, 105, 'es', 0, '00000001R');
+
+INSERT INTO CONFIGURACION (CLAVE, VALOR) VALUES
+    ('PRIMERVISTAZO_FILTRO_POR_USUARIO_DEPENDIENTE', '1'),
+    ('CONFIG_REPOSITORIO_ARBOL_MAXCHAR_LINEA', '40'),
+    ('CONFIG_VISTA_ARBOLES', 'lateral'),
+    ('CONFIG_TREEVIEW_SCROLL', '1');
+
+INSERT INTO TRADUCCIONES (IDIOMA, TEXTO, TRADUCCION) VALUES
+    ('es', 'Búsquedas', '{ico:5}Búsquedas');
+
+-- The general tree: Proyectos > Obras, an empty folder (hidden unless
+-- PRIMERVISTAZO_MOSTRAR_CARPETAS_VACIAS) and an attribute at the top; repository 2 has its own.
+INSERT INTO PRIMERVISTAZO_CARPETAS (ID, IDREPOSITORIO, IDPADRE, NOMBRE, ICONO, ORDEN) VALUES
+    (1, NULL, NULL, 'Proyectos', '1', 1),
+    (2, NULL, 1, 'Obras', '2', 2),
+    (3, NULL, NULL, 'Sin clasificar', '1', 3),
+    (4, 2, NULL, 'Proyectos en curso', '1', 1);
+
+INSERT INTO PRIMERVISTAZO_ATRIBUTOS (ID, IDREPOSITORIO, IDCARPETA, NOMBRE, ICONO, ORDEN, CONDICION, ORDENACION) VALUES
+    (1, NULL, NULL, 'Actividades de mis proyectos', '3', 0, 'PROYECTO IN (101,102,103)', 'ORDER BY FECHA DESC'),
+    (2, NULL, 1, 'Reuniones del proyecto 101', '3', 1, 'PROYECTO=101', 'ORDER BY FECHA'),
+    (3, NULL, 2, 'Pendientes', '3', 1, 'PROYECTO IN (101,102) AND FECHA >= datetime(''now'',''localtime'')', 'ORDER BY FECHA'),
+    (4, NULL, 2, 'Visitas de obra al proyecto 102 con la dirección facultativa', '3', 2, 'PROYECTO=102', 'ORDER BY FECHA DESC'),
+    (5, 2, 4, 'Proyecto 103', '3', 1, 'PROYECTO=103', 'ORDER BY FECHA DESC');
+
+INSERT INTO ACTIVIDADES (CONTRATO, PROYECTO, FECHA, TITULO, DESCRIPCION) VALUES
+    (1, 101, datetime('now','localtime','-10 days'), 'Reunión de arranque', 'Proyecto 101'),
+    (1, 101, datetime('now','localtime','-3 days'), 'Revisión de planos', 'Proyecto 101'),
+    (1, 101, datetime('now','localtime','+2 days'), 'Reunión de seguimiento', 'Proyecto 101'),
+    (1, 102, datetime('now','localtime','-5 days'), 'Visita de obra', 'Proyecto 102'),
+    (1, 102, datetime('now','localtime','+7 days'), 'Visita con la dirección facultativa', 'Proyecto 102'),
+    (1, 103, datetime('now','localtime','-1 days'), 'Presupuesto', 'Proyecto 103'),
+    (4, 101, datetime('now','localtime','-2 days'), 'Informe de avance', 'Proyecto 101'),
+    (4, 102, datetime('now','localtime','+1 days'), 'Replanteo', 'Proyecto 102'),
+    (4, 102, datetime('now','localtime','+3 days'), 'Hormigonado', 'Proyecto 102'),
+    (4, 102, datetime('now','localtime','+8 days'), 'Inspección', 'Proyecto 102');
+
+-- Saved searches over the agenda: two go into the "Búsquedas" group, one under the folder Obras.
+INSERT INTO BUSQUEDAS (ID, TABLA, IDREPOSITORIO, IDCARPETA, TEXTO, CONDICION, ORDEN) VALUES
+    (1, 'Agenda', NULL, NULL, '{ico:4}Próximas reuniones', 'TITULO LIKE ''Reunión%'' AND FECHA >= datetime(''now'',''localtime'')', 1),
+    (2, 'Agenda', NULL, NULL, '{ico:4}La semana pasada', 'FECHA BETWEEN datetime(''now'',''localtime'',''-7 days'') AND datetime(''now'',''localtime'')', 2),
+    (3, 'Agenda', NULL, 2, '{ico:4}Visitas de obra', 'TITULO LIKE ''Visita%''', 3);

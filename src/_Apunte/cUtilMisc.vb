@@ -137,6 +137,15 @@ Namespace _Apunte
             End Using
         End Function
 
+        ''' <summary>
+        ''' A tree node's text longer than a line: cut with "…", or else broken at spaces into lines
+        ''' (vbLf) of at most aMaxCaracteres, a longer word being split.
+        ''' </summary>
+        Public Function pAuxPreparaTextoArbol(ByVal aTexto As String, ByVal aMaxCaracteres As Integer, ByVal aRecortar As Boolean) As String
+            If aRecortar Then Return aTexto.Substring(0, aMaxCaracteres) & "…"
+            Return Regex.Replace(aTexto, "(.{1," & aMaxCaracteres & "})(?:\s+|$)|(.{" & aMaxCaracteres & "})", "$1$2" & vbLf).TrimEnd(CChar(vbLf))
+        End Function
+
         Public Function CalcularTituloDePagina(ByVal aCom As cComunArea, ByVal aTitulo As String) As String
             Return aTitulo
         End Function
