@@ -83,7 +83,7 @@ Public Class WFCalendario
         DefaultView = Request.QueryString("defview")
         pAux.vSesionName = "WFCalendario" & IdRep
         If Not IsPostBack Then
-            Session("WFCalendario" & IdRep) = Nothing
+            Session(VSESSIONPAGINA & IdRep) = Nothing
             ViewState.Clear()
         End If
 
@@ -97,7 +97,6 @@ Public Class WFCalendario
 
         AplicarconfiguracionPagina(CCom, Page)
 
-        If IsNull(pAux.LastVista) Then pAux.LastVista = cControlesParaCalendarioBase.aWeek(pAux.pb_Com)
 
 
         If pAux.LastVista = "year" Then
@@ -245,8 +244,8 @@ Public Class WFCalendario
         Try
             PWCalendario_SelectorDeAltasTitulo.InnerText = CCom.GetWord("¬Seleccione el tipo de elemento a añadir", Nothing)
             PWCalendario_SelectorDeAltasCancel.Attributes("class") = " PWicono PWicono_app_toolbar "
-            DynamicStyles.InnerText &= "#" & PWCalendario_SelectorDeAltasCancel.ID & "{ background:url('" & cAppIco.UrlIcoXNombre("calendario_cancelaraniadir.png", CCom) & "') no-repeat scroll center center;}"
-            DynamicStyles.InnerText &= "#" & PWCalendario_SelectorDeAltasCancel.ID & ":hover{ background:url('" & cAppIco.UrlIcoXNombre("calendario_cancelaraniadir_hover.png", CCom) & "') no-repeat scroll center center;}"
+            DynamicStyles.InnerHtml &= "#" & PWCalendario_SelectorDeAltasCancel.ID & "{ background:url('" & cAppIco.UrlIcoXNombre("calendario_cancelaraniadir.png", CCom) & "') no-repeat scroll center center;}"
+            DynamicStyles.InnerHtml &= "#" & PWCalendario_SelectorDeAltasCancel.ID & ":hover{ background:url('" & cAppIco.UrlIcoXNombre("calendario_cancelaraniadir_hover.png", CCom) & "') no-repeat scroll center center;}"
             PWCalendario_SelectorDeAltasCancel.Attributes("onclick") = "javascript:CancelarSeleccionTipoElementoAlta();"
             PWCalendario_SelectorDeAltasCab.Attributes("class") = " PWcabecera_toolbar "
             PWCalendario_SelectorDeAltasLista.Attributes("class") = " PWCalendarioAniadir_Tipo "
@@ -1043,9 +1042,8 @@ Public Class WFCalendario
                                                     vbTab & "var m = [SUSTITUIR_MONTH];                              " & vbCrLf & _
                                                     vbTab & "var y = [SUSTITUIR_YEAR];                               " & vbCrLf & _
                                                     "                                                           " & vbCrLf & _
-                                                    vbTab & "var calendar = $('#[SUSTITUIR_DIVCONTROL]').fullCalendar({ " & vbCrLf & _
-                                                    vbTab & vbTab & "    year: [SUSTITUIR_YEAR],                         " & vbCrLf & _
-                                                    vbTab & vbTab & "    month: [SUSTITUIR_MONTH],                       " & vbCrLf & _
+                                                    vbTab & "$('#[SUSTITUIR_DIVCONTROL]').fullCalendar('destroy'); var calendar = $('#[SUSTITUIR_DIVCONTROL]').fullCalendar({ " & vbCrLf & _
+                                                    vbTab & vbTab & "    defaultDate: date,                              " & vbCrLf & _
                                                     "           [SUSTITUIR_DAYSELECTED]                         " & vbCrLf & _
                                                     "           firstDay:1,                                     " & vbCrLf & _
                                                     "           weekMode:'liquid',                              " & vbCrLf & _
@@ -1065,9 +1063,9 @@ Public Class WFCalendario
                                                     vbTab & vbTab & vbTab & "editable: false,                                " & vbCrLf & _
                                                     "           allDayText: '[SUSTITUIR_LITERAL_ALLDAYTEXT]',   " & vbCrLf & _
                                                     "           axisFormat:'H:mm',                              " & vbCrLf & _
-                                                    "           timeFormat:{ agenda:'H:mm{\\H:mm}','':'H:mm{\\H:mm}' }," & vbCrLf & _
-                                                    "           columnFormat:{ month :'ddd',week :'ddd M/d', day: 'dddd M/d' }, " & vbCrLf & _
-                                                    "           titleFormat:'MMMM yyyy',                        " & vbCrLf & _
+                                                    "           timeFormat:'H:mm', displayEventEnd:true," & vbCrLf & _
+                                                    "           columnFormat:{ month :'ddd',week :'ddd M/D', day: 'dddd M/D' }, " & vbCrLf & _
+                                                    "           titleFormat:'MMMM YYYY',                        " & vbCrLf & _
                                                     "           buttonText: {                                   " & vbCrLf & _
                                                     "                               prev:     '&lsaquo;',       " & vbCrLf & _
                                                     "                               next:     '&rsaquo;',       " & vbCrLf & _
@@ -1148,11 +1146,11 @@ Public Class WFCalendario
                                                 "        CapaOpaca_.style.display='none'; CapaOpaca_.style.width='0'; CapaOpaca_.style.height='0'; " & _
                                                 "        CapaModal_.style.display='none';" & _
                                                 "        AjustarCapas(); } "
-        Public Const jqueryFullCalendarDayclick = " function(date, allDay, jsEvent, view) {  " & vbCrLf & _
+        Public Const jqueryFullCalendarDayclick = " function(date, jsEvent, view) { date = new Date(date.year(), date.month(), date.date()); " & vbCrLf & _
                                                   " var newview = view.name; " & vbCrLf & _
                                                   " var newviewC = 'CalendarioCabeceraVista_Mes'; " & vbCrLf & _
                                                   " var cambiarVista = false; " & vbCrLf & _
-                                                  " if (newview=='month') { newview = '[SUSTITUIR_DVISTA]'; newviewC='CalendarioCabeceraVista_Semana'; cambiarVista=true;} " & vbCrLf & _
+                                                  " if (newview=='month') { newview = '[SUSTITUIR_DVISTA]'; newviewC='CalendarioCabeceraVista_Dia'; cambiarVista=true;} " & vbCrLf & _
                                                   " else if(newview=='[SUSTITUIR_SVISTA]' ){ newview = '[SUSTITUIR_DVISTA]'; newviewC='CalendarioCabeceraVista_Dia'; cambiarVista=true;} " & vbCrLf & _
                                                   " else { newviewC='CalendarioCabeceraVista_Dia';} " & vbCrLf & _
                                                   " if (date.getMonth()==fullcalendar_getMonth()) {" & vbCrLf & _
@@ -1165,12 +1163,12 @@ Public Class WFCalendario
         Public Const jqueryFullCalendarEventRender = " function(event, element) { " & vbCrLf & _
                                                     "   var DesAux=event.description.replace(/\[COMMILLA]/g, '\''); " & vbCrLf & _
                                                     "   var TTAux=event.tooltip; " & vbCrLf & _
-                                                    "   if (TTAux !='') { element.find('.fc-event-inner').attr('title', TTAux ); }" & vbCrLf & _
-                                                    "   element.find('.fc-event-title').append(DesAux); " & vbCrLf & _
+                                                    "   if (TTAux !='') { element.find('.fc-content').attr('title', TTAux ); }" & vbCrLf & _
+                                                    "   element.find('.fc-title').append(DesAux); " & vbCrLf & _
                                                     "}"
 
         Public Const jqueryFullcalendarDayRender = " function(date, element, view) { " & vbCrLf & _
-                                                   " if (date.getMonth()==fullcalendar_getMonth() && date.getDate()==fullcalendar_getDate()) {" & vbCrLf & _
+                                                   " if (date.month()==fullcalendar_getMonth() && date.date()==fullcalendar_getDate()) {" & vbCrLf & _
                                                    " /*element.attr('style','background-color:red'); */" & vbCrLf & _
                                                    " }}"
 
@@ -1199,7 +1197,7 @@ Public Class WFCalendario
                 If IsNull(actDate) OrElse Not Integer.TryParse(actDate.Trim, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, DiaSeleccionado) Then
                     actDate = String.Empty
                 Else
-                    actDate = " date: " + DiaSeleccionado.ToString(System.Globalization.CultureInfo.InvariantCulture) + " ,"
+                    actDate = " defaultDate: moment(date).date(" + DiaSeleccionado.ToString(System.Globalization.CultureInfo.InvariantCulture) + "),"
                 End If
                 retorno = JQueryFullCalendar.Replace("[SUSTITUIR_DIVCONTROL]", Nombrecontrol)
 

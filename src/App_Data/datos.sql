@@ -23,3 +23,29 @@ INSERT INTO REPOSITORIOS_EMPLEADOS (IDREPOSITORIO, DNI) VALUES
     (1, '00000001R'), (2, '00000001R'), (3, '00000001R'),
     (1, '00000002W'), (2, '00000002W'),
     (2, '00000003A');
+
+-- Calendar 1: four filters the user may hide (two of them take new events, one starts hidden)
+-- and one locked. Events of this month and the next: timed, all-day (00:00, no end) and multi-day.
+INSERT INTO CALENDARIO_FILTROS (ID, IDREPOSITORIO, NOMBRE, DESCRIPCION, RGB_FONDO, RGB_TEXTO, RGB_BORDE, CSS_CLASS, BLOQUEADO, DESHABILITADO, PERMITE_ANIADIR, ACCION, ORDEN) VALUES
+    (1, 1, '¬Reuniones', '¬Reuniones del equipo', '#3a87ad', '#ffffff', '#2d6987', NULL, 0, 0, 1, 'MENSAJE|Reunión: [TITULO]', 1),
+    (2, 1, '¬Vacaciones', '¬Días libres', '#5cb85c', '#ffffff', NULL, NULL, 0, 0, 1, 'MENSAJE|Vacaciones: [TITULO]', 2),
+    (3, 1, '¬Festivos', '¬Festivos del calendario laboral', '#d9534f', '#ffffff', NULL, NULL, 1, 0, 0, 'MENSAJE|Festivo: [TITULO]', 3),
+    (4, 1, '¬Formación', '', '#f0ad4e', '#222222', NULL, NULL, 0, 0, 0, 'MENSAJE|Curso: [TITULO]', 4),
+    (5, 1, '¬Cumpleaños', '', '#b37fd1', '#ffffff', NULL, NULL, 0, 1, 0, '', 5);
+
+INSERT INTO ACTIVIDADES (CONTRATO, FECHA, FECHAFIN, TITULO, DESCRIPCION, IDFILTRO) VALUES
+    (1, datetime('now','localtime','start of day','+12 hours'), datetime('now','localtime','start of day','+12 hours','+30 minutes'), 'Reunión diaria', 'Seguimiento de tareas', 1),
+    (1, datetime('now','localtime','start of month','+2 days','+10 hours'), datetime('now','localtime','start of month','+2 days','+11 hours'), 'Reunión semanal', 'Sala 2', 1),
+    (1, datetime('now','localtime','start of month','+9 days','+16 hours'), datetime('now','localtime','start of month','+9 days','+17 hours','+30 minutes'), 'Reunión de proyecto', '', 1),
+    (1, datetime('now','localtime','start of month','+1 month','+4 days','+9 hours'), datetime('now','localtime','start of month','+1 month','+4 days','+10 hours'), 'Reunión mensual', '', 1),
+    (1, datetime('now','localtime','start of month','+1 month','+11 days'), datetime('now','localtime','start of month','+1 month','+15 days','+23 hours'), 'Vacaciones de Ana', '', 2),
+    (1, datetime('now','localtime','start of month','+14 days'), NULL, 'Fiesta local', '', 3),
+    (1, datetime('now','localtime','start of month','+1 month'), NULL, 'Fiesta regional', '', 3),
+    (1, datetime('now','localtime','start of month','+19 days'), NULL, 'Curso de seguridad', 'En línea', 4),
+    (1, datetime('now','localtime','start of month','+21 days','+9 hours'), datetime('now','localtime','start of month','+23 days','+18 hours'), 'Curso intensivo', 'Tres días', 4),
+    (1, datetime('now','localtime','start of month','+1 month','+7 days','+9 hours'), datetime('now','localtime','start of month','+1 month','+7 days','+14 hours'), 'Taller', '', 4),
+    (1, datetime('now','localtime','start of month','+6 days'), NULL, 'Cumpleaños de Luis', '', 5);
+
+INSERT INTO CALENDARIO_DIAS (IDREPOSITORIO, FECHA, TOOLTIP, RGB_FONDO, RGB_TEXTO, RGB_BORDE) VALUES
+    (1, date('now','localtime','start of month','+1 month','-1 day'), '¬Cierre de mes', '#fff3b0', '#222222', '#d4b106'),
+    (1, date('now','localtime','start of month','+1 month','+24 days'), '¬Inventario', '#fff3b0', '#222222', '#d4b106');

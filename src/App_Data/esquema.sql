@@ -62,3 +62,37 @@ CREATE TABLE ACTIVIDADES (
     TITULO TEXT NOT NULL,
     DESCRIPCION TEXT NOT NULL DEFAULT ''
 );
+
+-- The filters of a calendar repository: each is a kind of event (its events are the ACTIVIDADES
+-- rows with its IDFILTRO). BLOQUEADO: the user may not hide or show it; DESHABILITADO: hidden
+-- when the page opens; PERMITE_ANIADIR: the user may add events of it by selecting a span;
+-- ACCION: what clicking one of its events runs (result functions "NAME|argument", one a line,
+-- "[TITULO]" stands for the event's title).
+CREATE TABLE CALENDARIO_FILTROS (
+    ID INTEGER PRIMARY KEY,
+    IDREPOSITORIO INTEGER NOT NULL REFERENCES REPOSITORIOS(ID),
+    NOMBRE TEXT NOT NULL,
+    DESCRIPCION TEXT NOT NULL DEFAULT '',
+    RGB_FONDO TEXT,
+    RGB_TEXTO TEXT,
+    RGB_BORDE TEXT,
+    CSS_CLASS TEXT,
+    BLOQUEADO INTEGER NOT NULL DEFAULT 0,
+    DESHABILITADO INTEGER NOT NULL DEFAULT 0,
+    PERMITE_ANIADIR INTEGER NOT NULL DEFAULT 0,
+    ACCION TEXT NOT NULL DEFAULT '',
+    ORDEN INTEGER NOT NULL DEFAULT 0
+);
+
+ALTER TABLE ACTIVIDADES ADD COLUMN IDFILTRO INTEGER REFERENCES CALENDARIO_FILTROS(ID);
+
+-- Days a calendar marks in its mini calendar whatever filters are shown (FECHA as yyyy-MM-dd).
+CREATE TABLE CALENDARIO_DIAS (
+    IDREPOSITORIO INTEGER NOT NULL REFERENCES REPOSITORIOS(ID),
+    FECHA TEXT NOT NULL,
+    TOOLTIP TEXT NOT NULL,
+    RGB_FONDO TEXT,
+    RGB_TEXTO TEXT,
+    RGB_BORDE TEXT,
+    PRIMARY KEY (IDREPOSITORIO, FECHA)
+);

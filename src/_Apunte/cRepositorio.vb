@@ -16,7 +16,7 @@ Namespace _Apunte
 
         ''' <summary>Builds the class that fits the row's type from a REPOSITORIOS row.</summary>
         Public Shared Function Crear(ByVal aCom As cComunArea, ByVal aFila As DataRow) As cRepositorio
-            Dim Rep As New cRepositorio
+            Dim Rep As cRepositorio = If(CInt(aFila("TIPO")) = eTipo.tCalendario, New cCalendario, New cRepositorio)
             Rep.MiCom = aCom
             Rep.Id = CStr(aFila("ID"))
             Rep.Tipo = CType(CInt(aFila("TIPO")), eTipo)
