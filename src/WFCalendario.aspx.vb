@@ -1161,7 +1161,7 @@ Public Class WFCalendario
                                                   "           SelectedView(document.getElementById(newviewC)); }" & vbCrLf & _
                                                   "} "
         Public Const jqueryFullCalendarEventRender = " function(event, element) { " & vbCrLf & _
-                                                    "   var DesAux=event.description.replace(/\[COMMILLA]/g, '\''); " & vbCrLf & _
+                                                    "   var DesAux=(event.description||'').replace(/\[COMMILLA]/g, '\''); " & vbCrLf & _
                                                     "   var TTAux=event.tooltip; " & vbCrLf & _
                                                     "   if (TTAux !='') { element.find('.fc-content').attr('title', TTAux ); }" & vbCrLf & _
                                                     "   element.find('.fc-title').append(DesAux); " & vbCrLf & _
