@@ -1,4 +1,3 @@
-Imports System.Net
 Imports System.Text.RegularExpressions
 
 ''' <summary>The calendar page over HTTP, its Ajax methods as the page's script calls them, and the rules of cCalendario.</summary>
@@ -45,13 +44,12 @@ Public Class Calendario
     <InlineData("")>
     <InlineData("?id=99")>
     <InlineData("?id=2")>
-    Public Sub UnIdQueNoEsUnCalendarioLlevaAlInicio(ByVal aQuery As String)
-        Dim Peticion As HttpWebRequest = CType(WebRequest.Create(Navegador.Sitio & "WFCalendario.aspx" & aQuery), HttpWebRequest)
-        Peticion.AllowAutoRedirect = False
-        Using Respuesta As HttpWebResponse = CType(Peticion.GetResponse(), HttpWebResponse)
-            Assert.Equal(HttpStatusCode.Found, Respuesta.StatusCode)
-            Assert.EndsWith("/WFPrimerVistazo.aspx", Respuesta.Headers("Location"))
-        End Using
+    Public Sub UnIdQueNoEsUnCalendarioLlevaAlInicioConElMensaje(ByVal aQuery As String)
+        Dim N As New Navegador
+        Dim Html As String = N.GetPagina("WFCalendario.aspx" & aQuery)
+        Assert.EndsWith("/WFPrimerVistazo.aspx", N.UltimaUrl)
+        Assert.Contains("alert('Error. Repositorio no válido');", Html)
+        Assert.DoesNotContain("alert(", N.GetPagina("WFPrimerVistazo.aspx"))
     End Sub
 
     <Fact>

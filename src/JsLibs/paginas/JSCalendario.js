@@ -87,3 +87,13 @@ function AjustarCapas() {
 
 $(document).on('submit', 'form', GuardarVistaYFecha);
 $(window).on('resize', AjustarCapas);
+
+// The header's refresh reloads the page by a fresh GET, which starts anew: the view and date
+// shown go with it as the page's own fecha and defview parameters.
+$(document).on('click', '#WFCalendario_refresh', function () {
+    var c = fullcalendar_(), url = new URL(location.href);
+    if (!c) return;
+    url.searchParams.set('fecha', c.fullCalendar('getDate').format('DD/MM/YYYY'));
+    url.searchParams.set('defview', fullcalendar_getView());
+    location.href = url.toString();
+});
