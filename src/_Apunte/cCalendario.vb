@@ -26,7 +26,7 @@ Namespace _Apunte
             End Property
 
             Friend Shared Function DesdeFila(ByVal aFila As DataRow) As cColor
-                Return New cColor With {.RGBFondo = Texto(aFila, "RGB_FONDO"), .RGBTexto = Texto(aFila, "RGB_TEXTO"), .RGBBorde = Texto(aFila, "RGB_BORDE")}
+                Return New cColor With {.RGBFondo = cBasedatos.Texto(aFila("RGB_FONDO")), .RGBTexto = cBasedatos.Texto(aFila("RGB_TEXTO")), .RGBBorde = cBasedatos.Texto(aFila("RGB_BORDE"))}
             End Function
         End Class
 
@@ -78,10 +78,10 @@ Namespace _Apunte
         Public Sub ReiniciaFiltros()
             pFiltros = New Collection
             For Each Fila As DataRow In MiCom.BaseDatos.Consulta("SELECT * FROM CALENDARIO_FILTROS WHERE IDREPOSITORIO=@p0 ORDER BY ORDEN, ID", Id).Rows
-                Dim Filtro As New cCalendarioFiltro With {.Id = CStr(Fila("ID")), .Nombre = CStr(Fila("NOMBRE")), .Descripcion = Texto(Fila, "DESCRIPCION"),
+                Dim Filtro As New cCalendarioFiltro With {.Id = CStr(Fila("ID")), .Nombre = CStr(Fila("NOMBRE")), .Descripcion = cBasedatos.Texto(Fila("DESCRIPCION")),
                     .Bloqueado = CInt(Fila("BLOQUEADO")) <> 0, .Deshabilitado = CInt(Fila("DESHABILITADO")) <> 0,
-                    .PermiteAniadirEventos = CInt(Fila("PERMITE_ANIADIR")) <> 0, .Accion = Texto(Fila, "ACCION"), .Color = cColor.DesdeFila(Fila)}
-                Filtro.Color.CssClass = Texto(Fila, "CSS_CLASS")
+                    .PermiteAniadirEventos = CInt(Fila("PERMITE_ANIADIR")) <> 0, .Accion = cBasedatos.Texto(Fila("ACCION")), .Color = cColor.DesdeFila(Fila)}
+                Filtro.Color.CssClass = cBasedatos.Texto(Fila("CSS_CLASS"))
                 pFiltros.Add(Filtro, Filtro.Id)
             Next
         End Sub
@@ -113,7 +113,7 @@ Namespace _Apunte
                 Dim Filtro As cCalendarioFiltro = CType(Filtros(CStr(Fila("IDFILTRO"))), cCalendarioFiltro)
                 If Filtro.Deshabilitado Then Continue For
                 Dim Titulo As String = CStr(Fila("TITULO"))
-                Dim Evento As New cCalendarioEvento With {.Fecha = Fecha(Fila, "FECHA"), .Titulo = Titulo, .Descripcion = Texto(Fila, "DESCRIPCION"),
+                Dim Evento As New cCalendarioEvento With {.Fecha = Fecha(Fila, "FECHA"), .Titulo = Titulo, .Descripcion = cBasedatos.Texto(Fila("DESCRIPCION")),
                     .Tooltip = MiCom.GetWord(Filtro.Nombre), .Evento = Filtro.Accion.Replace("[TITULO]", MiCom.GetWord(Titulo)), .Color = Filtro.Color}
                 Evento.Fechafin = If(Fila("FECHAFIN") Is DBNull.Value, Evento.Fecha, Fecha(Fila, "FECHAFIN"))
                 Evento.TenerEncuentaLaDuracion = Evento.Fechafin > Evento.Fecha
@@ -156,10 +156,6 @@ Namespace _Apunte
                 MiCom.MiContratoId, Desde, Hasta, Filtro.Nombre, Filtro.Id)
             Filtro.Deshabilitado = False
             Return New cCalculoAccionResultados(MiCom.BaseDatos, Filtro.Accion.Replace("[TITULO]", MiCom.GetWord(Filtro.Nombre)))
-        End Function
-
-        Private Shared Function Texto(ByVal aFila As DataRow, ByVal aColumna As String) As String
-            Return If(aFila(aColumna) Is DBNull.Value, String.Empty, CStr(aFila(aColumna)))
         End Function
 
         ''' <summary>Dates are stored as text, with or without the time.</summary>

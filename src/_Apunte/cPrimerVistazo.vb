@@ -41,7 +41,7 @@ Namespace _Apunte
                     Dim Atributo As New cPrimerVistazoAtributo(aCom, Me)
                     Atributo.SqlCond = " WHERE CONTRATO=" & Contrato & " AND (" & CStr(Fila("CONDICION")) & ")"
                     Atributo.SqlOrden = " " & CStr(Fila("ORDENACION")) & " "
-                    Atributo.IdBusqueda = Texto(Fila("IDBUSQUEDA"))
+                    Atributo.IdBusqueda = cBasedatos.Texto(Fila("IDBUSQUEDA"))
                     Atributo.Numero = CStr(aCom.BaseDatos.Escalar("SELECT COUNT(*) FROM ACTIVIDADES" & Atributo.SqlCond))
                     Item = Atributo
                 End If
@@ -49,19 +49,15 @@ Namespace _Apunte
                 Item.Key = CStr(Fila("TIPO")) & Item.Id
                 Item.Nombre = CStr(Fila("NOMBRE"))
                 Item.NombreTraducido = aCom.GetWord(Item.Nombre)
-                Item.IdIcono = Texto(Fila("ICONO"))
+                Item.IdIcono = cBasedatos.Texto(Fila("ICONO"))
                 AllItems.Add(Item, Item.Key)
             Next
             For Each Fila As DataRow In Filas.Rows
                 Dim Item As cPrimerVistazoItem = AllItems(CStr(Fila("TIPO")) & CStr(Fila("ID")))
-                Dim Carpeta As String = "C" & Texto(Fila("IDPADRE"))
+                Dim Carpeta As String = "C" & cBasedatos.Texto(Fila("IDPADRE"))
                 If AllItems.Contains(Carpeta) Then AllItems(Carpeta).Inferiores.Add(Item) Else pBase.Add(Item)
             Next
             Return pBase
-        End Function
-
-        Private Shared Function Texto(ByVal aValor As Object) As String
-            Return If(IsDBNull(aValor), String.Empty, CStr(aValor))
         End Function
 
         Public Function FindCarpetaXId(ByVal aId As String) As cPrimerVistazoCarpeta

@@ -84,6 +84,11 @@ Namespace _Comunes
             End Using
         End Function
 
+        ''' <summary>A column that may be NULL, as text.</summary>
+        Public Shared Function Texto(ByVal aValor As Object) As String
+            Return If(IsDBNull(aValor), String.Empty, CStr(aValor))
+        End Function
+
         ''' <summary>Dates go in as text in FORMATO_FECHA, which is how the scripts store them.</summary>
         Private Function Comando(ByVal aSql As String, ByVal aValores() As Object) As SqliteCommand
             Abrir()
