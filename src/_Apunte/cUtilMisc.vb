@@ -1,3 +1,5 @@
+' Sign-in stand-in: PrepararPagina_ below takes the signed-in user from the appSetting
+' "usuario_conectado" in web.config, as sign-in is not part of this code.
 Imports System.IO
 Imports System.Text.RegularExpressions
 
@@ -17,9 +19,8 @@ Namespace _Apunte
         End Enum
 
         ''' <summary>
-        ''' Sign-in is not part of this code: the appSetting "usuario_conectado" names the signed-in
-        ''' user (a stand-in). The common area is built on a session's first request and reused
-        ''' after. The client libraries (jQuery), the calendar's libraries and the page's own
+        ''' The common area is built for the signed-in user (see the top of this file) on a session's
+        ''' first request and reused after. The client libraries (jQuery), the calendar's libraries and the page's own
         ''' script go into the head in that order, so the page's scripts find them.
         ''' </summary>
         Public Function PrepararPagina_(ByVal aPagina As Page, ByRef aPreferencias As cPreferenciasDeUsuario, ByVal aConLibreriasCliente As Boolean,
