@@ -20,7 +20,7 @@ Public Class WFListaActividades
         Dim Id As String = Request.QueryString("Id")
         If Atributos Is Nothing OrElse Not Atributos.Contains(Id) Then Return Nothing
         Dim Atributo As cPrimerVistazoAtributo = Atributos(Id)
-        Return pCom.BaseDatos.Consulta(SELECT_ACTIVIDADES & Atributo.SqlCond & Atributo.SqlOrden)
+        Return pCom.BaseDatos.Consulta(SELECT_ACTIVIDADES & Atributo.SqlCond & Atributo.SqlOrden, Atributo.Parametros.ToArray)
     End Function
 
     Protected Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload

@@ -33,9 +33,7 @@ Namespace _Apunte
             For Each Funcion As String() In aAccion.Funciones
                 Select Case Funcion(0)
                     Case "MENSAJE"
-                        Dim Body As Control = pPagina.FindControl("MyBody")
-                        If Body Is Nothing Then Body = pPagina.Form
-                        Body.Controls.Add(fAux_Script("alert(" & Str2JavascriptParametro(pFormulario.Catalogo.MiCom.GetWord(Funcion(1)), "'") & ");"))
+                        AniadirAlerta(pPagina, "MyBody", pFormulario.Catalogo.MiCom.GetWord(Funcion(1)))
                     Case Else
                         aDesconocidas &= Funcion(0) & " "
                 End Select

@@ -21,11 +21,6 @@ Namespace _Apunte
     ''' <summary>The user's page preferences; PrepararPagina_ hands one to each page.</summary>
     <Serializable()> _
     Public Class cPreferenciasDeUsuario
-        Public Idioma As String
-
-        Public Sub New(ByVal aCom As cComunArea)
-            Idioma = aCom.MiIdioma
-        End Sub
     End Class
 
     ''' <summary>How PrepararPagina_ is told to show the page's messages.</summary>

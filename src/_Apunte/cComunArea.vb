@@ -25,12 +25,13 @@ Namespace _Apunte
         ''' <summary>An unknown DNI leaves the area anonymous: no repositories, no employee.</summary>
         Public Sub New(ByVal aBaseDatos As cBasedatos, ByVal aDNI As String)
             pBaseDatos = aBaseDatos
-            Dim Filas As DataTable = pBaseDatos.Consulta("SELECT DNI, NOMBRE, APELLIDOS, IDCONTRATO, IDPERSONAL, IDIOMA, SUPERADMINISTRADOR FROM EMPLEADOS WHERE DNI=@p0", aDNI)
-            If Filas.Rows.Count = 0 Then Exit Sub
-            With Filas.Rows(0)
-                MiDNI = CStr(.Item("DNI"))
-                MiNombre = (CStr(.Item("NOMBRE")) & " " & CStr(.Item("APELLIDOS"))).Trim
-                MiContratoId = CInt(.Item("IDCONTRATO"))
+            pEmpleado = New cEmpleado(Me)
+            Dim Fila As DataRow = pEmpleado.FilaXDNI(aDNI)
+            If Fila Is Nothing Then Exit Sub
+            MiDNI = pEmpleado.DNI
+            MiNombre = pEmpleado.NombreCompleto
+            MiContratoId = pEmpleado.IDContrato
+            With Fila
                 MiPersonalId = CInt(.Item("IDPERSONAL"))
                 MiIdioma = CStr(.Item("IDIOMA"))
                 SUPERADMINISTRADOR = CInt(.Item("SUPERADMINISTRADOR")) <> 0
@@ -138,10 +139,6 @@ Namespace _Apunte
 
         Public ReadOnly Property MiEmpleadoObject() As cEmpleado
             Get
-                If pEmpleado Is Nothing Then
-                    pEmpleado = New cEmpleado(Me)
-                    pEmpleado.LoadXDNI(MiDNI)
-                End If
                 Return pEmpleado
             End Get
         End Property

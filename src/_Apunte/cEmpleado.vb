@@ -13,10 +13,15 @@ Namespace _Apunte
         End Sub
 
         Public Function LoadXDNI(ByVal aDNI As String) As Boolean
-            Dim Filas As DataTable = pCom.BaseDatos.Consulta("SELECT DNI, NOMBRE, APELLIDOS, IDCONTRATO FROM EMPLEADOS WHERE DNI=@p0", aDNI)
-            If Filas.Rows.Count = 0 Then Return False
+            Return FilaXDNI(aDNI) IsNot Nothing
+        End Function
+
+        ''' <summary>Loads the employee and gives his whole row, for what the common area takes from it besides; Nothing for an unknown DNI.</summary>
+        Friend Function FilaXDNI(ByVal aDNI As String) As DataRow
+            Dim Filas As DataTable = pCom.BaseDatos.Consulta("SELECT * FROM EMPLEADOS WHERE DNI=@p0", aDNI)
+            If Filas.Rows.Count = 0 Then Return Nothing
             Cargar(Filas.Rows(0))
-            Return True
+            Return Filas.Rows(0)
         End Function
 
         Private Sub Cargar(ByVal aFila As DataRow)

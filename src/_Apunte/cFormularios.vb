@@ -13,12 +13,9 @@ Namespace _Apunte
         End Sub
     End Class
 
-    ''' <summary>A form on a page: its catalog, the element that holds it and its "touched" field.</summary>
+    ''' <summary>A form on a page, with its catalog.</summary>
     Public Class cControlFormulario
         Public Catalogo As cCatalogFormularioDePalo
-        Public Contenedor As HtmlGenericControl
-        Public Pagina As Page
-        Public Tocado As HiddenField
     End Class
 
     Public Class cUtilForm
@@ -33,26 +30,19 @@ Namespace _Apunte
             Dim Div As New HtmlGenericControl("div")
             Div.ID = aId
             aContenedor.Controls.Add(Div)
-            Return New cControlFormulario With {.Catalogo = aCatalogo, .Contenedor = Div, .Pagina = aPagina, .Tocado = aTocado}
+            Return New cControlFormulario With {.Catalogo = aCatalogo}
         End Function
     End Class
 
     Public Class cUtilModal
         ''' <summary>
-        ''' Shows the opaque and modal layers while the page says a modal is open ("1" in the
-        ''' indicator), hiding the controls listed meanwhile; otherwise both layers stay hidden.
+        ''' The opaque and modal layers start hidden on every response: the page's script shows them
+        ''' (the calendar's type selector) and hides them again. The other arguments serve real forms.
         ''' </summary>
         Public Shared Sub GestionDeCamposModales(ByVal aModal As HtmlGenericControl, ByVal aOpaca As HtmlGenericControl, ByVal aIndicativo As HtmlInputHidden,
                 ByVal aPagina As Page, ByVal aControlesOcultos As Collection, ByVal aFormulario As cControlFormulario)
-            Dim Abierto As Boolean = (aIndicativo.Value = "1")
-            For Each Capa As HtmlGenericControl In New HtmlGenericControl() {aModal, aOpaca}
-                Capa.Style("display") = If(Abierto, "block", "none")
-            Next
-            If aControlesOcultos Is Nothing Then Exit Sub
-            For Each IdControl As String In aControlesOcultos
-                Dim Control As HtmlControl = TryCast(aPagina.FindControl(IdControl), HtmlControl)
-                If Control IsNot Nothing Then Control.Style("visibility") = If(Abierto, "hidden", "visible")
-            Next
+            aModal.Style("display") = "none"
+            aOpaca.Style("display") = "none"
         End Sub
     End Class
 

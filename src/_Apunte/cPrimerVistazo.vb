@@ -39,10 +39,11 @@ Namespace _Apunte
                     Item = New cPrimerVistazoCarpeta
                 Else
                     Dim Atributo As New cPrimerVistazoAtributo(aCom, Me)
-                    Atributo.SqlCond = " WHERE CONTRATO=" & Contrato & " AND (" & CStr(Fila("CONDICION")) & ")"
+                    Atributo.SqlCond = " WHERE CONTRATO=@p0 AND (" & CStr(Fila("CONDICION")) & ")"
+                    Atributo.Parametros.Add(Contrato)
                     Atributo.SqlOrden = " " & CStr(Fila("ORDENACION")) & " "
                     Atributo.IdBusqueda = cBasedatos.Texto(Fila("IDBUSQUEDA"))
-                    Atributo.Numero = CStr(aCom.BaseDatos.Escalar("SELECT COUNT(*) FROM ACTIVIDADES" & Atributo.SqlCond))
+                    Atributo.Numero = CStr(aCom.BaseDatos.Escalar("SELECT COUNT(*) FROM ACTIVIDADES" & Atributo.SqlCond, Atributo.Parametros.ToArray))
                     Item = Atributo
                 End If
                 Item.Id = CStr(Fila("ID"))
@@ -99,12 +100,16 @@ Namespace _Apunte
         Inherits cPrimerVistazoItem
     End Class
 
-    ''' <summary>The activities WHERE SqlCond, listed in SqlOrden (fragments after "FROM ACTIVIDADES").</summary>
+    ''' <summary>
+    ''' The activities WHERE SqlCond, listed in SqlOrden (fragments after "FROM ACTIVIDADES"); the
+    ''' condition's values @p0, @p1… travel in Parametros, in that order.
+    ''' </summary>
     <Serializable()> _
     Public Class cPrimerVistazoAtributo
         Inherits cPrimerVistazoItem
         Public SqlCond As String = String.Empty
         Public SqlOrden As String = String.Empty
+        Public Parametros As New List(Of Object)
         ''' <summary>Its activities are grouped by project under it.</summary>
         Public RealizadaAgrupacion As Boolean
         Public MiCom As cComunArea

@@ -33,13 +33,15 @@ Namespace _Apunte
             If Atributo Is Nothing Then Exit Sub
             aNodo.chilNodes.Clear()
             Atributo.Inferiores.Clear()
-            For Each Fila As DataRow In Atributo.MiCom.BaseDatos.Consulta("SELECT IFNULL(PROYECTO,''), COUNT(*) FROM ACTIVIDADES" & Atributo.SqlCond & " GROUP BY 1 ORDER BY 1").Rows
+            For Each Fila As DataRow In Atributo.MiCom.BaseDatos.Consulta("SELECT IFNULL(PROYECTO,''), COUNT(*) FROM ACTIVIDADES" & Atributo.SqlCond & " GROUP BY 1 ORDER BY 1", Atributo.Parametros.ToArray).Rows
                 Dim Proyecto As String = CStr(Fila(0))
                 Dim Grupo As New cPrimerVistazoAtributo(Atributo.MiCom, aArbol)
                 Grupo.Id = Atributo.Id & "_" & Proyecto
                 Grupo.Key = Atributo.Key & "_" & Proyecto
                 Grupo.NombreTraducido = Atributo.MiCom.GetWord("¬Proyecto") & " " & Proyecto
-                Grupo.SqlCond = Atributo.SqlCond & If(Proyecto = "", " AND PROYECTO IS NULL", " AND PROYECTO=" & Proyecto)
+                Grupo.SqlCond = Atributo.SqlCond & If(Proyecto = "", " AND PROYECTO IS NULL", " AND PROYECTO=@p" & Atributo.Parametros.Count)
+                Grupo.Parametros.AddRange(Atributo.Parametros)
+                If Proyecto <> "" Then Grupo.Parametros.Add(Fila(0))
                 Grupo.SqlOrden = Atributo.SqlOrden
                 Grupo.Numero = CStr(Fila(1))
                 Atributo.Inferiores.Add(Grupo)

@@ -34,7 +34,7 @@ Namespace _Apunte
             Else
                 Com.Reabrir()
             End If
-            aPreferencias = New cPreferenciasDeUsuario(Com)
+            aPreferencias = New cPreferenciasDeUsuario
 
             Dim Scripts As New List(Of String)
             If aConLibreriasCliente Then Scripts.Add("./node_modules/jquery/dist/jquery.min.js")
@@ -99,9 +99,14 @@ Namespace _Apunte
 
         Public Sub LogErrorYAlert(ByVal aOrigen As Object, ByVal aMensaje As String, ByVal aCom As cComunArea, ByVal aProcedimiento As String, ByVal aPagina As Page, ByVal aIdBody As String)
             Console.Error.WriteLine("{0:s} {1}.{2}: {3}", Date.Now, aOrigen.GetType.Name, aProcedimiento, aMensaje)
+            AniadirAlerta(aPagina, aIdBody, aProcedimiento & ": " & aMensaje.Split(CChar(vbLf))(0).Trim)
+        End Sub
+
+        ''' <summary>An alert in the element aIdBody of the page, or in its form where there is no such element.</summary>
+        Public Sub AniadirAlerta(ByVal aPagina As Page, ByVal aIdBody As String, ByVal aMensaje As String)
             Dim Body As Control = aPagina.FindControl(aIdBody)
             If Body Is Nothing Then Body = aPagina.Form
-            Body.Controls.Add(fAux_Script(ScriptAlerta(aProcedimiento & ": " & aMensaje.Split(CChar(vbLf))(0).Trim)))
+            Body.Controls.Add(fAux_Script(ScriptAlerta(aMensaje)))
         End Sub
 
         Private Function ScriptAlerta(ByVal aMensaje As String) As String

@@ -13,13 +13,13 @@ Namespace _Comunes
             Return Not IsNull(aTexto)
         End Function
 
-        ''' <summary>Query values such as "1", "true" or "si"; anything else unknown gives the default.</summary>
+        ''' <summary>"1" or "0", as the settings and the query keep them; anything else gives the default.</summary>
         Public Function Str2Bool(ByVal aTexto As String, ByVal aDefecto As Boolean) As Boolean
             If IsNull(aTexto) Then Return aDefecto
             Select Case aTexto.Trim.ToLowerInvariant
-                Case "1", "true", "si", "sí", "s", "yes", "on"
+                Case "1"
                     Return True
-                Case "0", "false", "no", "n", "off"
+                Case "0"
                     Return False
             End Select
             Return aDefecto
