@@ -745,7 +745,7 @@ Public Class WFCalendario
                 SpanHoy.Attributes("class") = " text-links PWLink "
                 SpanHoy.Style.Item("margin-left") = "5px;"
                 SpanHoy.Attributes("onclick") = _
-                    "javascript:WFCalendario_call_Shrd_CargarCalendario(" & MiCalendario.Id & "," & MiCom.BaseDatos.Now.ToString("yyyyMMdd") & ",""" & aDay(MiCom) & ""","""" );"
+                    "javascript:WFCalendario_call_Shrd_CargarCalendario(" & MiCalendario.Id & "," & MiCom.BaseDatos.Now.ToString("yyyyMMdd") & ",""" & aDay(MiCom) & """,""" & hoy.Day & """ );"
 
                 SpanHoy.InnerText = MiCom.GetWord("¬Hoy", Nothing)
                 SpanControlMenosUno.Controls.Add(SpanHoy)
@@ -1105,7 +1105,7 @@ Public Class WFCalendario
                                                      "   document.getElementById('HiddenFielEvento').value = calEvent.action;" & vbCrLf & _
                                                      "   document.getElementById('PWCalendario_ClickOnEvent').click();" & vbCrLf & _
                                                      "}"
-        Public Const jqueryFullCalendarSelect = " function(start, end, jsEvent, view) { " & vbCrLf & _
+        Public Const jqueryFullCalendarSelect = " function(start, end, jsEvent, view) { if (!end.hasTime()) end = moment(end).subtract(1,'days'); " & vbCrLf & _
                                                 "       if (moment(end).diff(start,'minutes') <=30 ) return;" & vbCrLf & _
                                                 "       document.getElementById('HiddenFieSelectFini').value=moment(start).format('YYYYMMDDHHmm');" & _
                                                 "        document.getElementById('HiddenFieSelectFfin').value=moment(end).format('YYYYMMDDHHmm');" & _
@@ -1120,7 +1120,7 @@ Public Class WFCalendario
                                                 "        CapaModal_.style.display='block'; if (!CapaModal_.style.width) { CapaModal_.style.width=CapaModal_.offsetWidth+'px'; CapaModal_.style.height=CapaModal_.offsetHeight+'px'; }" & _
                                                 "        AjustarCapas();" & _
                                                 "    }"
-        Public Const jqueryFullCalendarSelectSinSeleccion = " function(start, end, jsEvent, view) { " & vbCrLf & _
+        Public Const jqueryFullCalendarSelectSinSeleccion = " function(start, end, jsEvent, view) { if (!end.hasTime()) end = moment(end).subtract(1,'days'); " & vbCrLf & _
                                                 "       if (moment(end).diff(start,'minutes') <=30 ) return;" & vbCrLf & _
                                                 "       document.getElementById('HiddenFieSelectFini').value=moment(start).format('YYYYMMDDHHmm');" & _
                                                 "        document.getElementById('HiddenFieSelectFfin').value=moment(end).format('YYYYMMDDHHmm');" & _
@@ -1155,7 +1155,7 @@ Public Class WFCalendario
                                                   " else { newviewC='CalendarioCabeceraVista_Dia';} " & vbCrLf & _
                                                   " if (date.getMonth()==fullcalendar_getMonth()) {" & vbCrLf & _
                                                   "   $('#[SUSTITUIR_DIVCONTROL]').fullCalendar('gotoDate',date); }" & vbCrLf & _
-                                                  " else { SelectDiaCalendarioMini(date.getFullYear(),date.getMonth()+1,date.getDate(), fullcalendar_getView());  }" & vbCrLf & _
+                                                  " else { SelectDiaCalendarioMini(date.getFullYear(),date.getMonth()+1,date.getDate(), newview);  }" & vbCrLf & _
                                                   " if (cambiarVista) { " & vbCrLf & _
                                                   "           $('#[SUSTITUIR_DIVCONTROL]').fullCalendar('changeView', newview); " & vbCrLf & _
                                                   "           SelectedView(document.getElementById(newviewC)); }" & vbCrLf & _
@@ -1197,7 +1197,7 @@ Public Class WFCalendario
                 If IsNull(actDate) OrElse Not Integer.TryParse(actDate.Trim, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, DiaSeleccionado) Then
                     actDate = String.Empty
                 Else
-                    actDate = " defaultDate: moment(date).date(" + DiaSeleccionado.ToString(System.Globalization.CultureInfo.InvariantCulture) + "),"
+                    actDate = " defaultDate: moment(date).date(" + Math.Min(DiaSeleccionado, Date.DaysInMonth(aFecha.Year, aFecha.Month)).ToString(System.Globalization.CultureInfo.InvariantCulture) + "),"
                 End If
                 retorno = JQueryFullCalendar.Replace("[SUSTITUIR_DIVCONTROL]", Nombrecontrol)
 

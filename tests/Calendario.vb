@@ -34,6 +34,7 @@ Public Class Calendario
         Assert.Contains("WFCalendario_call_Shrd_CargarCalendario (1," & Date.Today.ToString("yyyyMMdd") & ",(actVista?actVista:""agendaWeek"")", Html)
         Assert.Matches("id=""cMiniDAY" & Mes.AddDays(2).ToString("yyyyMMdd") & """[^>]*title=""[^""]*Reunión semanal", CStr(V(0)))
         Assert.Contains("id=""CalendarioCabeceraVista_Year""", CStr(V(1)))
+        Assert.Contains(Date.Today.ToString("yyyyMMdd") & ",&quot;agendaDay&quot;,&quot;" & Date.Today.Day & "&quot; );", CStr(V(1)))
         Assert.Matches("class="" text-links PWLink active "" [^>]*&quot;agendaWeek&quot;", CStr(V(1)))
         Assert.Contains("defaultView:'agendaWeek'", CStr(V(2)))
         Assert.Contains("title: 'Reunión semanal'", CStr(V(2)))
@@ -65,6 +66,8 @@ Public Class Calendario
         N.Ajax("WFCalendario", "Shrd_Act", "1", "10/03/2030", "agendaDay")
         Html = N.PostBack("WFCalendario.aspx?id=1", Html, New Dictionary(Of String, String) From {{"PWCalendario_ClickOnEvent", ""}})
         Assert.Contains("(1,20300310,(actVista?actVista:""agendaDay"")", Html)
+        N.Ajax("WFCalendario", "Shrd_Act", "1", "31/01/2030", "month")
+        Assert.Contains("defaultDate: moment(date).date(28),", CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, 20300228, "month", "", False), Object())(2)))
     End Sub
 
     <Fact>
@@ -104,7 +107,7 @@ Public Class Calendario
             Script = CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, CInt(Dia), "month", "", False), Object())(2))
             Assert.Contains("{ title: 'Vacaciones',   start: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,9,0),   end: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,11,0)", Script)
         Finally
-            BaseDelSitio().Ejecutar("DELETE FROM ACTIVIDADES WHERE TITULO='¬Vacaciones'")
+            BaseDelSitio().Ejecutar("DELETE FROM ACTIVIDADES WHERE TITULO='Vacaciones'")
         End Try
     End Sub
 
@@ -112,7 +115,7 @@ Public Class Calendario
     Public Sub UnMesYUnAnioDanLosEventosDeLosFiltrosMostradosYMarcanSusDias()
         Dim Com As New cComunArea(BaseNueva(), "00000001R")
         For Each Fila As Object() In {New Object() {1, "2030-03-04 10:00:00", "2030-03-04 11:00:00", "T"}, New Object() {4, "2030-03-05 00:00:00", Nothing, "A"},
-                New Object() {2, "2030-02-27 09:00:00", "2030-03-02 18:00:00", "L"}, New Object() {2, "2030-02-10 00:00:00", "2030-02-23 00:00:00", "P"},
+                New Object() {2, "2030-02-27 09:00:00", "2030-03-02 18:00:00", "L"}, New Object() {2, "2030-02-10 00:00:00", "2030-02-26 00:00:00", "P"},
                 New Object() {5, "2030-03-06 00:00:00", Nothing, "C"}, New Object() {1, "2030-07-01 10:00:00", Nothing, "J"}}
             Com.BaseDatos.Ejecutar("INSERT INTO ACTIVIDADES (IDFILTRO, FECHA, FECHAFIN, TITULO) VALUES (@p0, @p1, @p2, @p3)", Fila)
         Next
@@ -125,7 +128,7 @@ Public Class Calendario
         Assert.True(Uno(#3/4/2030#).TenerEncuentaLaDuracion And Not Uno(#3/4/2030#).LongEvent)
         Assert.False(Uno(#3/5/2030#).TenerEncuentaLaDuracion Or Uno(#3/5/2030#).LongEvent)
         Assert.True(Uno(#2/27/2030#).LongEvent)
-        Assert.Equal("P", Uno(#2/22/2030#).Titulo)
+        Assert.Equal("P", Uno(#2/25/2030#).Titulo)
         Assert.False(Cal.Eventos.ContainsKey(#3/6/2030#))
         Assert.Equal("L", Cal.Dias(#3/2/2030#).Tooltip)
         Assert.Equal("#ff0", Cal.Dias(#3/4/2030#).Color.RGBFondo)
@@ -160,7 +163,6 @@ Public Class Calendario
         Assert.Null(Cal.EjecutarAccionSelect("203003040900", "203003041100", "9"))
         CType(Cal.Filtros("5"), cCalendarioFiltro).PermiteAniadirEventos = True
         Assert.Empty(Cal.EjecutarAccionSelect("203003040900", "203003041100", "5").Funciones)
-        Assert.False(CType(Cal.Filtros("5"), cCalendarioFiltro).Deshabilitado)
-        Assert.Equal(1L, CLng(Com.BaseDatos.Escalar("SELECT COUNT(*) FROM ACTIVIDADES WHERE IDFILTRO=5 AND FECHA='2030-03-04 09:00:00' AND FECHAFIN='2030-03-04 11:00:00' AND CONTRATO=1")))
+        Assert.Equal(1L, CLng(Com.BaseDatos.Escalar("SELECT COUNT(*) FROM ACTIVIDADES WHERE IDFILTRO=5 AND FECHA='2030-03-04 09:00:00' AND FECHAFIN='2030-03-04 11:00:00' AND CONTRATO=1 AND TITULO='Cumpleaños'")))
     End Sub
 End Class

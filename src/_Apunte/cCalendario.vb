@@ -92,11 +92,14 @@ Namespace _Apunte
             Eventos.Clear()
         End Sub
 
-        ''' <summary>The month of the date, with the days of its first and last weeks shown beside it.</summary>
+        ''' <summary>
+        ''' The month of the date, with the days of its first and last weeks shown beside it: from the
+        ''' Monday of its first week, the first day the calendars draw, which earlier events are filed under.
+        ''' </summary>
         Public Sub CargarCalendarioXFecha(ByVal aFecha As Date, ByVal aForzar As Boolean)
             FechaInicio = aFecha
             Dim Primero As New Date(aFecha.Year, aFecha.Month, 1)
-            Cargar("M" & Primero.ToString("yyyyMM"), Primero.AddDays(-7), Primero.AddMonths(1).AddDays(7), aForzar)
+            Cargar("M" & Primero.ToString("yyyyMM"), Primero.AddDays(-((Primero.DayOfWeek + 6) Mod 7)), Primero.AddMonths(1).AddDays(7), aForzar)
         End Sub
 
         Public Sub CargarCalendarioXYear(ByVal aAnio As Integer, ByVal aForzar As Boolean)
@@ -143,7 +146,7 @@ Namespace _Apunte
 
         ''' <summary>
         ''' A span selected in the week or day view ('YYYYMMDDHHmm' each) becomes an event of the filter,
-        ''' which is shown from then on; the action to run is the new event's. Nothing when nothing was added.
+        ''' stored under the name the user reads; the action to run is the new event's. Nothing when nothing was added.
         ''' </summary>
         Public Function EjecutarAccionSelect(ByVal aFini As String, ByVal aFfin As String, ByVal aIdFiltro As String) As cCalculoAccionResultados
             Dim Desde, Hasta As Date
@@ -153,8 +156,7 @@ Namespace _Apunte
                 OrElse Not Date.TryParseExact(aFini, "yyyyMMddHHmm", CultureInfo.InvariantCulture, DateTimeStyles.None, Desde) _
                 OrElse Not Date.TryParseExact(aFfin, "yyyyMMddHHmm", CultureInfo.InvariantCulture, DateTimeStyles.None, Hasta) Then Return Nothing
             MiCom.BaseDatos.Ejecutar("INSERT INTO ACTIVIDADES (CONTRATO, FECHA, FECHAFIN, TITULO, IDFILTRO) VALUES (@p0, @p1, @p2, @p3, @p4)",
-                MiCom.MiContratoId, Desde, Hasta, Filtro.Nombre, Filtro.Id)
-            Filtro.Deshabilitado = False
+                MiCom.MiContratoId, Desde, Hasta, MiCom.GetWord(Filtro.Nombre), Filtro.Id)
             Return New cCalculoAccionResultados(MiCom.BaseDatos, Filtro.Accion.Replace("[TITULO]", MiCom.GetWord(Filtro.Nombre)))
         End Function
 

@@ -36,6 +36,14 @@ function YearView(ver) {
         DivFullCalendar.style.display = '';
         DivCalendarioMini.style.display = '';
         if (fullcalendar_()) fullcalendar_().fullCalendar('render');
+        // The filters may have changed in the year view: the calendar is loaded again with the date
+        // and the view shown once the caller has chosen it (the header's buttons change the view
+        // after this), unless the caller is itself loading it and has emptied the calendar.
+        setTimeout(function () {
+            var c = fullcalendar_();
+            if (c && $('#DivFullCalendar').children().length)
+                WFCalendario_call_Shrd_CargarCalendario(idCalendario(), parseInt(c.fullCalendar('getDate').format('YYYYMMDD'), 10), fullcalendar_getView(), fullcalendar_getDate());
+        }, 0);
     }
 }
 
@@ -87,13 +95,3 @@ function AjustarCapas() {
 
 $(document).on('submit', 'form', GuardarVistaYFecha);
 $(window).on('resize', AjustarCapas);
-
-// The header's refresh reloads the page by a fresh GET, which starts anew: the view and date
-// shown go with it as the page's own fecha and defview parameters.
-$(document).on('click', '#WFCalendario_refresh', function () {
-    var c = fullcalendar_(), url = new URL(location.href);
-    if (!c) return;
-    url.searchParams.set('fecha', c.fullCalendar('getDate').format('DD/MM/YYYY'));
-    url.searchParams.set('defview', fullcalendar_getView());
-    location.href = url.toString();
-});
