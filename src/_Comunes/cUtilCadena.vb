@@ -16,7 +16,7 @@ Namespace _Comunes
         ''' <summary>"1" or "0", as the settings and the query keep them; anything else gives the default.</summary>
         Public Function Str2Bool(ByVal aTexto As String, ByVal aDefecto As Boolean) As Boolean
             If IsNull(aTexto) Then Return aDefecto
-            Select Case aTexto.Trim.ToLowerInvariant
+            Select Case aTexto.Trim
                 Case "1"
                     Return True
                 Case "0"
