@@ -155,9 +155,10 @@ Namespace _Apunte
             If Not Filtro.PermiteAniadirEventos _
                 OrElse Not Date.TryParseExact(aFini, "yyyyMMddHHmm", CultureInfo.InvariantCulture, DateTimeStyles.None, Desde) _
                 OrElse Not Date.TryParseExact(aFfin, "yyyyMMddHHmm", CultureInfo.InvariantCulture, DateTimeStyles.None, Hasta) Then Return Nothing
+            Dim Titulo As String = MiCom.GetWord(Filtro.Nombre)
             MiCom.BaseDatos.Ejecutar("INSERT INTO ACTIVIDADES (CONTRATO, FECHA, FECHAFIN, TITULO, IDFILTRO) VALUES (@p0, @p1, @p2, @p3, @p4)",
-                MiCom.MiContratoId, Desde, Hasta, MiCom.GetWord(Filtro.Nombre), Filtro.Id)
-            Return New cCalculoAccionResultados(MiCom.BaseDatos, Filtro.Accion.Replace("[TITULO]", MiCom.GetWord(Filtro.Nombre)))
+                MiCom.MiContratoId, Desde, Hasta, Titulo, Filtro.Id)
+            Return New cCalculoAccionResultados(MiCom.BaseDatos, Filtro.Accion.Replace("[TITULO]", Titulo))
         End Function
 
         ''' <summary>Dates are stored as text, with or without the time.</summary>
