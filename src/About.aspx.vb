@@ -65,7 +65,7 @@ Partial Class Default2
 
         Dim config_pre_auto As String = System.Configuration.ConfigurationManager.AppSettings.Get("modopreautentificacion")
         Me.AddInfo("Modo de pre-autenticacion", config_pre_auto)
-        If config_pre_auto.ToLower.Trim <> "webconfig" Then
+        If IsNull(config_pre_auto) OrElse config_pre_auto.ToLower.Trim <> "webconfig" Then
             Dim config_rootkey As String = System.Configuration.ConfigurationManager.AppSettings.Get("config_info_rootkey")
             ' The root key is listed only when it is set and differs from the default key,
             ' ignoring case and surrounding spaces.
@@ -122,7 +122,7 @@ Partial Class Default2
     End Sub
     Protected Sub AddTitulo(ByVal Titulo As String)
         Dim li As New HtmlGenericControl("li")
-        li.InnerHtml = "<b style='text-decoration:uderline;'>" & Titulo.ToUpper & "</b>"
+        li.InnerHtml = "<b style='text-decoration:underline;'>" & Titulo.ToUpper & "</b>"
         Ul.Controls.Add(li)
     End Sub
     Protected Sub AddSeparador()

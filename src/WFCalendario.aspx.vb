@@ -160,7 +160,7 @@ Public Class WFCalendario
             Dim lcFecha As New cCIBFecha(pAux.LastStrFecha, "dd/MM/yyyy", Nothing)
             If Not lcFecha.IsNothing Then pFecha = lcFecha.Fecha
         Else
-            pAux.LastStrFecha = pFecha.ToString("yyyyMMdd")
+            pAux.LastStrFecha = pFecha.ToString("dd/MM/yyyy")
         End If
         CargarFiltros()
         strFecha = _FunctionCargarCalendarioMini
@@ -522,7 +522,7 @@ Public Class WFCalendario
         Try
             Dim aCadena As String = HiddenFielEvento.Value
             If IsNull(aCadena) Then Exit Sub
-            aCadena = _Comunes.cUtilCrypto.FastDecrypt(aCadena, "RANDOMNUMBER" & GetType(cControlFullCalendar).Name, "")
+            aCadena = _Comunes.cUtilCrypto.FastDecrypt(aCadena, cControlFullCalendar.RANDOMNUMBER & GetType(cControlFullCalendar).Name, "")
             Dim laAccion As New cCalculoAccionResultados(CCom.BaseDatos, aCadena)
             Dim miEjecutor As New cEjecutorDeFuncionesResultado_ParaUsarEnFormularios(CFAuxiliarVacio, Page)
             Dim Ignorar As String = String.Empty
@@ -545,8 +545,8 @@ Public Class WFCalendario
                 Dim miEjecutor As New cEjecutorDeFuncionesResultado_ParaUsarEnFormularios(CFAuxiliarVacio, Page)
                 Dim Ignorar As String = String.Empty
                 miEjecutor.EjecutarFuncionesResultado(laAccion, Ignorar)
-                If pCal.Filtros.Contains(HiddenFieSelectTipo.Value) Then
-                    DirectCast(pCal.Filtros.Item(HiddenFieSelectTipo.Value), cCalendarioFiltro).Deshabilitado = False
+                If pCal.Filtros.Contains(aTipoDeAlta) Then
+                    DirectCast(pCal.Filtros.Item(aTipoDeAlta), cCalendarioFiltro).Deshabilitado = False
                 End If
             Else
                 'No hay accion devuelta, no hacemos nada
@@ -1035,6 +1035,8 @@ Public Class WFCalendario
     Class cControlFullCalendar
         Inherits cControlesParaCalendarioBase
         Protected IEOld As Boolean = False
+        ' The key of the events' actions, a random number drawn when the application starts.
+        Public Shared ReadOnly RANDOMNUMBER As String = Guid.NewGuid.ToString("N")
         Public Const JQueryFullCalendar As String = "$(document).ready(function() {" & vbCrLf & _
                                                     "                                                           " & vbCrLf & _
                                                     vbTab & "var date = new Date([SUSTITUIR_YEAR],[SUSTITUIR_MONTH],[SUSTITUIR_DAY]); " & vbCrLf & _
@@ -1213,20 +1215,20 @@ Public Class WFCalendario
                 retorno = retorno.Replace("[SUSTITUIR_DAYSELECTED]", actDate)
 
 
-                Tsalto = MiCom.GetWord("¬""Enero"",""Febrero"",""Marzo"",""Abril"",""Mayo"",""Junio"",""Julio"",""Agosto"",""Septiembre"",""Octubre"",""Noviembre"",""Diciembre""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "'")
+                Tsalto = MiCom.GetWord("¬""Enero"",""Febrero"",""Marzo"",""Abril"",""Mayo"",""Junio"",""Julio"",""Agosto"",""Septiembre"",""Octubre"",""Noviembre"",""Diciembre""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
                 retorno = retorno.Replace("[SUSTITUIR_MONTHNAMES]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Ene"",""Feb"",""Mar"",""Abr"",""May"",""Jun"",""Jul"",""Ago"",""Sep"",""Oct"",""Nov"",""Dic""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "'")
+                Tsalto = MiCom.GetWord("¬""Ene"",""Feb"",""Mar"",""Abr"",""May"",""Jun"",""Jul"",""Ago"",""Sep"",""Oct"",""Nov"",""Dic""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
                 retorno = retorno.Replace("[SUSTITUIR_MONTHNAMESSHORT]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Domingo"",""Lunes"",""Martes"",""Miércoles"",""Jueves"",""Viernes"",""Sábado""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "'")
+                Tsalto = MiCom.GetWord("¬""Domingo"",""Lunes"",""Martes"",""Miércoles"",""Jueves"",""Viernes"",""Sábado""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
                 retorno = retorno.Replace("[SUSTITUIR_DAYNAMES]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Dom"",""Lun"",""Mar"",""Mié"",""Jue"",""Vie"",""Sáb""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "'")
+                Tsalto = MiCom.GetWord("¬""Dom"",""Lun"",""Mar"",""Mié"",""Jue"",""Vie"",""Sáb""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
                 retorno = retorno.Replace("[SUSTITUIR_DAYNAMESSHORT]", Tsalto)
 
-                retorno = retorno.Replace("[SUSTITUIR_LITERAL_HOY]", MiCom.GetWord("¬Hoy", Nothing))
-                retorno = retorno.Replace("[SUSTITUIR_LITERAL_MES]", MiCom.GetWord("¬Mes", Nothing))
-                retorno = retorno.Replace("[SUSTITUIR_LITERAL_SEMANA]", MiCom.GetWord("¬Semana", Nothing))
-                retorno = retorno.Replace("[SUSTITUIR_LITERAL_DIA]", MiCom.GetWord("¬Día", Nothing))
-                retorno = retorno.Replace("[SUSTITUIR_LITERAL_ALLDAYTEXT]", MiCom.GetWord("¬Todo el día", Nothing).Replace("'", "''"))
+                retorno = retorno.Replace("[SUSTITUIR_LITERAL_HOY]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Hoy", Nothing)))
+                retorno = retorno.Replace("[SUSTITUIR_LITERAL_MES]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Mes", Nothing)))
+                retorno = retorno.Replace("[SUSTITUIR_LITERAL_SEMANA]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Semana", Nothing)))
+                retorno = retorno.Replace("[SUSTITUIR_LITERAL_DIA]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Día", Nothing)))
+                retorno = retorno.Replace("[SUSTITUIR_LITERAL_ALLDAYTEXT]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Todo el día", Nothing)))
 
 
                 retorno = retorno.Replace("[SUSTITUIR_SVISTA]", Svista)
@@ -1278,7 +1280,7 @@ Public Class WFCalendario
                                 laCadena = JQueryFullCalendarEvent
                             End If
 
-                            laCadena = laCadena.Replace("[SUSTITUIR_TITLE]", MiCom.GetWord(p.Titulo, Nothing).Replace("'", "''").Replace(vbCrLf, " "))
+                            laCadena = laCadena.Replace("[SUSTITUIR_TITLE]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord(p.Titulo, Nothing).Replace(vbCrLf, " ")))
 
                             Dim Descripcion As String = "<br/><div>"
                             If p.Descripcion.StartsWith(_Apunte.cUtilCaracteresEspeciales.INDICADOR_CODIGOHTML_JPLAN) Then
@@ -1292,9 +1294,9 @@ Public Class WFCalendario
 
 
 
-                            laCadena = laCadena.Replace("[SUSTITUIR_DESCRIPTION]", Descripcion.Replace("'", "[COMMILLA]"))
+                            laCadena = laCadena.Replace("[SUSTITUIR_DESCRIPTION]", HttpUtility.JavaScriptStringEncode(Descripcion.Replace("'", "[COMMILLA]")))
                             Dim aux As String = p.Tooltip
-                            laCadena = laCadena.Replace("[SUSTITUIR_TOOLTIP]", aux.Replace("""", """"""))
+                            laCadena = laCadena.Replace("[SUSTITUIR_TOOLTIP]", HttpUtility.JavaScriptStringEncode(aux))
                             laCadena = laCadena.Replace("[SUSTITUIR_YEAR]", F.Year.ToString)
                             laCadena = laCadena.Replace("[SUSTITUIR_MONTH]", (F.Month - 1).ToString)
                             laCadena = laCadena.Replace("[SUSTITUIR_DAY]", F.Day.ToString)
@@ -1326,7 +1328,7 @@ Public Class WFCalendario
 
                             Dim aAccion As String = p.Evento
                             If Not IsNull(aAccion) Then
-                                aAccion = _Comunes.cUtilCrypto.FastEncrypt(aAccion, "RANDOMNUMBER" & GetType(cControlFullCalendar).Name, "")
+                                aAccion = _Comunes.cUtilCrypto.FastEncrypt(aAccion, RANDOMNUMBER & GetType(cControlFullCalendar).Name, "")
                             End If
                             laCadena = laCadena.Replace("[SUSTITUIR_ACTION]", aAccion.Replace("'", "''"))
 
@@ -1339,7 +1341,7 @@ Public Class WFCalendario
                 retorno = retorno.Replace("[SUSTITUIR_X_LISTA_DE_EVENTOS]", eventos)
                 Return retorno
             Catch ex As Exception
-                Return ex.Message
+                Return "alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "');"
             End Try
         End Function
     End Class

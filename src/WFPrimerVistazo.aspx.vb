@@ -316,8 +316,9 @@ Public Class WFPrimerVistazoForm
     End Function
 
     Protected Sub Page_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
-        If Not String.IsNullOrEmpty(pAux.pb_Com.Traducir) Then
-            iframeListaActiv.Attributes("src") += "&traducir=" & pAux.pb_Com.Traducir
+        Dim Src As String = If(iframeListaActiv.Attributes("src"), String.Empty)
+        If Not String.IsNullOrEmpty(pAux.pb_Com.Traducir) AndAlso Not Src.Contains("traducir=") Then
+            iframeListaActiv.Attributes("src") = Src & If(Src.Contains("?"), "&", "?") & "traducir=" & pAux.pb_Com.Traducir
         End If
     End Sub
 
@@ -520,7 +521,7 @@ Public Class WFPrimerVistazoForm
                 Next
             End If
         Catch ex As Exception
-
+            Call cUtilMisc.LogExcepcionYAlert(Me, ex, cCom, "CargarRamasHijas", Me, MyBody.ID)
         End Try
 
     End Sub

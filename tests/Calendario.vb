@@ -39,6 +39,21 @@ Public Class Calendario
         Assert.Contains("defaultView:'agendaWeek'", CStr(V(2)))
         Assert.Contains("title: 'Reunión semanal'", CStr(V(2)))
         Assert.DoesNotContain("Cumpleaños de Luis", CStr(V(2)))
+
+        ' Apostrophes, line breaks and backslashes in an event's title, description and tooltip (its filter's name).
+        Base = BaseDelSitio()
+        Base.Ejecutar("INSERT INTO ACTIVIDADES (CONTRATO, FECHA, TITULO, DESCRIPCION, IDFILTRO) VALUES (1, @p0, 'O''Brien', @p1, 1)", Mes.AddDays(3).ToString("yyyy-MM-dd 10:00:00"), "a" & vbCrLf & "b\")
+        Base.Ejecutar("UPDATE CALENDARIO_FILTROS SET NOMBRE='¬Reuniones d''equipo' WHERE ID=1")
+        Try
+            Dim Script As String = CStr(Abrir(New Navegador, "month", Html)(2))
+            Assert.Contains("{ title: 'O\u0027Brien'", Script)
+            Assert.Contains("tooltip:'Reuniones d\u0027equipo'", Script)
+            Assert.Contains("a\r\nb\\\u003c/div\u003e'", Script)
+        Finally
+            Base.Ejecutar("DELETE FROM ACTIVIDADES WHERE TITULO='O''Brien'")
+            Base.Ejecutar("UPDATE CALENDARIO_FILTROS SET NOMBRE='¬Reuniones' WHERE ID=1")
+            Base.Cerrar()
+        End Try
     End Sub
 
     <Theory>
@@ -58,6 +73,7 @@ Public Class Calendario
         Dim N As New Navegador
         Dim Html As String = N.GetPagina("WFCalendario.aspx?id=1&fecha=15/03/2030&defview=month&sc=1")
         Assert.Contains("(1,20300315,(actVista?actVista:""month"")", Html)
+        Assert.Contains("defaultDate: moment(date).date(15),", CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, 20300315, "month", "", False), Object())(2)))
         Assert.Contains("class=""PWTabs"" style=""display:none;""", Html)
         Html = N.GetPagina("WFCalendario.aspx?id=1")
         Assert.Contains("(1," & Date.Today.ToString("yyyyMMdd") & ",(actVista?actVista:""agendaWeek"")", Html)
@@ -94,6 +110,12 @@ Public Class Calendario
         Dim Html As String = Nothing
         Dim Script As String = CStr(Abrir(N, "month", Html)(2))
         Dim Accion As String = Regex.Match(Script, "title: 'Reunión semanal'.*?action:'([^']*)'", RegexOptions.Singleline).Groups(1).Value
+        Dim ConLaClaveDelCodigo As String = Nothing
+        Try
+            ConLaClaveDelCodigo = cUtilCrypto.FastDecrypt(Accion, "RANDOMNUMBERcControlFullCalendar", "")
+        Catch ex As Exception
+        End Try
+        Assert.NotEqual("MENSAJE|Reunión: Reunión semanal", ConLaClaveDelCodigo)
         Html = N.PostBack("WFCalendario.aspx?id=1", Html, New Dictionary(Of String, String) From {{"HiddenFielEvento", Accion}, {"PWCalendario_ClickOnEvent", ""}})
         Assert.Contains("alert('Reunión: Reunión semanal');", Html)
 
@@ -106,7 +128,17 @@ Public Class Calendario
             Assert.Contains("name=""HiddenFieldFiltros"" value=""1,2,3,4""", Html)
             Script = CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, CInt(Dia), "month", "", False), Object())(2))
             Assert.Contains("{ title: 'Vacaciones',   start: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,9,0),   end: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,11,0)", Script)
+
+            ' With one filter that takes new events there is no type to choose; the new event's filter is shown again all the same.
+            BaseDelSitio().Ejecutar("UPDATE CALENDARIO_FILTROS SET PERMITE_ANIADIR=0 WHERE ID=1")
+            N = New Navegador
+            Abrir(N, "month", Html)
+            CambioDeFiltro(N, "2", False)
+            Html = N.PostBack("WFCalendario.aspx?id=1", Html, New Dictionary(Of String, String) From {
+                {"HiddenFieSelectFini", Dia & "0900"}, {"HiddenFieSelectFfin", Dia & "1100"}, {"HiddenFieSelectTipo", ""}, {"PWCalendario_Select", ""}})
+            Assert.Contains("name=""HiddenFieldFiltros"" value=""1,2,3,4""", Html)
         Finally
+            BaseDelSitio().Ejecutar("UPDATE CALENDARIO_FILTROS SET PERMITE_ANIADIR=1 WHERE ID=1")
             BaseDelSitio().Ejecutar("DELETE FROM ACTIVIDADES WHERE TITULO='Vacaciones'")
         End Try
     End Sub

@@ -88,6 +88,9 @@ Public Class PrimerVistazo
         Html = Clic(Nav, PAGINA, Html, "C1")
         Assert.Equal("WFVacia.aspx", Marco(Html))
         Assert.Contains(">Proyectos</span>", Html)
+        Html = Nav.GetPagina(PAGINA & "?traducir=1")
+        Assert.Equal("WFVacia.aspx?traducir=1", Marco(Html))
+        Assert.Equal("WFVacia.aspx?traducir=1", Marco(Clic(Nav, PAGINA & "?traducir=1", Html, "")))
     End Sub
 
     <Fact>

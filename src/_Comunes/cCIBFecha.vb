@@ -22,9 +22,8 @@ Namespace _Comunes
         Public Fecha As Date
         Public IsNothing As Boolean = True
 
-        ''' <summary>The calendar also writes yyyyMMdd where dates are later read in the given format.</summary>
         Public Sub New(ByVal aTexto As String, ByVal aFormato As String, ByVal aNoUsado As Object)
-            IsNothing = Not Date.TryParseExact(aTexto, New String() {aFormato, "yyyyMMdd"}, CultureInfo.InvariantCulture, DateTimeStyles.None, Fecha)
+            IsNothing = Not Date.TryParseExact(aTexto, aFormato, CultureInfo.InvariantCulture, DateTimeStyles.None, Fecha)
         End Sub
 
         Public Sub New(ByVal aFecha As Date)
