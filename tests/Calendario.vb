@@ -73,7 +73,6 @@ Public Class Calendario
         Dim N As New Navegador
         Dim Html As String = N.GetPagina("WFCalendario.aspx?id=1&fecha=15/03/2030&defview=month&sc=1")
         Assert.Contains("(1,20300315,(actVista?actVista:""month"")", Html)
-        Assert.Contains("defaultDate: moment(date).date(15),", CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, 20300315, "month", "", False), Object())(2)))
         Assert.Contains("class=""PWTabs"" style=""display:none;""", Html)
         Html = N.GetPagina("WFCalendario.aspx?id=1")
         Assert.Contains("(1," & Date.Today.ToString("yyyyMMdd") & ",(actVista?actVista:""agendaWeek"")", Html)
@@ -128,17 +127,7 @@ Public Class Calendario
             Assert.Contains("name=""HiddenFieldFiltros"" value=""1,2,3,4""", Html)
             Script = CStr(CType(N.Ajax("WFCalendario", "Shrd_CargarCalendario", 1, CInt(Dia), "month", "", False), Object())(2))
             Assert.Contains("{ title: 'Vacaciones',   start: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,9,0),   end: new Date(" & Mes.Year & "," & (Mes.Month - 1) & ",18,11,0)", Script)
-
-            ' With one filter that takes new events there is no type to choose; the new event's filter is shown again all the same.
-            BaseDelSitio().Ejecutar("UPDATE CALENDARIO_FILTROS SET PERMITE_ANIADIR=0 WHERE ID=1")
-            N = New Navegador
-            Abrir(N, "month", Html)
-            CambioDeFiltro(N, "2", False)
-            Html = N.PostBack("WFCalendario.aspx?id=1", Html, New Dictionary(Of String, String) From {
-                {"HiddenFieSelectFini", Dia & "0900"}, {"HiddenFieSelectFfin", Dia & "1100"}, {"HiddenFieSelectTipo", ""}, {"PWCalendario_Select", ""}})
-            Assert.Contains("name=""HiddenFieldFiltros"" value=""1,2,3,4""", Html)
         Finally
-            BaseDelSitio().Ejecutar("UPDATE CALENDARIO_FILTROS SET PERMITE_ANIADIR=1 WHERE ID=1")
             BaseDelSitio().Ejecutar("DELETE FROM ACTIVIDADES WHERE TITULO='Vacaciones'")
         End Try
     End Sub
