@@ -155,7 +155,7 @@ Public Class WFCalendario
 
 
     Protected Sub Page_SaveStateComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SaveStateComplete
-        Dim strFecha As String
+        Dim strScript As String
         If Not IsNull(pAux.LastStrFecha) Then
             Dim lcFecha As New cCIBFecha(pAux.LastStrFecha, "dd/MM/yyyy", Nothing)
             If Not lcFecha.IsNothing Then pFecha = lcFecha.Fecha
@@ -163,12 +163,12 @@ Public Class WFCalendario
             pAux.LastStrFecha = pFecha.ToString("dd/MM/yyyy")
         End If
         CargarFiltros()
-        strFecha = _FunctionCargarCalendarioMini
-        If EsExplorer6YalesVale(Page) Or EsLaMierdaDelExplorer7(Page) Or EsExplorer8(Page) Then strFecha = _FunctionCargarCalendarioMini
-        strFecha = strFecha.Replace("[SUSTITUIRXID]", IdRep)
-        strFecha = strFecha.Replace("[SUSTITUIRXFECHA]", pFecha.ToString("yyyyMMdd"))
-        strFecha = strFecha.Replace("[SUSTITUIRXDEFAULTVIEW]", HttpUtility.JavaScriptStringEncode(CStr(IIf(IsNull(pAux.LastVista), cControlesParaCalendarioBase.aWeek(pAux.pb_Com), pAux.LastVista))))
-        MyBody.Controls.Add(fAux_Script(strFecha))
+        strScript = _FunctionCargarCalendarioMini
+        If EsExplorer6YalesVale(Page) Or EsLaMierdaDelExplorer7(Page) Or EsExplorer8(Page) Then strScript = _FunctionCargarCalendarioMini
+        strScript = strScript.Replace("[SUSTITUIRXID]", IdRep)
+        strScript = strScript.Replace("[SUSTITUIRXFECHA]", pFecha.ToString("yyyyMMdd"))
+        strScript = strScript.Replace("[SUSTITUIRXDEFAULTVIEW]", HttpUtility.JavaScriptStringEncode(CStr(IIf(IsNull(pAux.LastVista), cControlesParaCalendarioBase.aWeek(pAux.pb_Com), pAux.LastVista))))
+        MyBody.Controls.Add(fAux_Script(strScript))
 
         If EsExplorer6YalesVale(Page) OrElse EsLaMierdaDelExplorer7(Page) Then
             MyBody.Controls.Add(fAux_Script(_FunctionCambiarFiltroConsulta))
@@ -258,7 +258,7 @@ Public Class WFCalendario
             Dim ControlLeyendaChecks As New System.Web.UI.HtmlControls.HtmlGenericControl("ul")
             Dim LeyendaDeLaDerecha As HtmlGenericControl
             Dim LeyendaDeLaDerecha_Color As HtmlGenericControl
-            Dim ElElementoLI As HtmlGenericControl
+            Dim LeyendaDeLaDerecha_Texto As HtmlGenericControl
             Dim NumeroDeFiltrosQueSePuedenQuitar As Integer
 
 
@@ -323,11 +323,11 @@ Public Class WFCalendario
                 End If
                 LeyendaDeLaDerecha_Color.InnerText = "  "
                 LeyendaDeLaDerecha.Controls.Add(LeyendaDeLaDerecha_Color)
-                ElElementoLI = New HtmlGenericControl("span")
-                ElElementoLI.InnerText = CCom.GetWord(MiFiltro.Nombre, Nothing)
-                ElElementoLI.Attributes("class") = " PWCalendarioLeyenda_Texto "
+                LeyendaDeLaDerecha_Texto = New HtmlGenericControl("span")
+                LeyendaDeLaDerecha_Texto.InnerText = CCom.GetWord(MiFiltro.Nombre, Nothing)
+                LeyendaDeLaDerecha_Texto.Attributes("class") = " PWCalendarioLeyenda_Texto "
 
-                LeyendaDeLaDerecha.Controls.Add(ElElementoLI)
+                LeyendaDeLaDerecha.Controls.Add(LeyendaDeLaDerecha_Texto)
             Next
 
 
@@ -668,9 +668,9 @@ Public Class WFCalendario
                 divControl.Attributes("class") = " PWCalendarioCabeceraBloque "
                 divControl.ID = "DivCalendarioCabecera"
 
-                Dim SpanControlMenosUno As HtmlGenericControl = New HtmlGenericControl("span")
-                SpanControlMenosUno.ID = "CalendarioCabeceraNavCal"
-                divControl.Controls.Add(SpanControlMenosUno)
+                Dim SpanNavegacion As HtmlGenericControl = New HtmlGenericControl("span")
+                SpanNavegacion.ID = "CalendarioCabeceraNavCal"
+                divControl.Controls.Add(SpanNavegacion)
 
                 Dim divControlMenosUno As HtmlGenericControl = New HtmlGenericControl("span")
                 divControlMenosUno.Attributes("class") = " PWMiniButton "
@@ -679,7 +679,7 @@ Public Class WFCalendario
                 ControlMenosUno = New HtmlImage
                 ControlMenosUno.Src = cAppIco.UrlIcoXNombre("calendario_anterior.png", MiCom)
                 divControlMenosUno.Controls.Add(ControlMenosUno)
-                SpanControlMenosUno.Controls.Add(divControlMenosUno)
+                SpanNavegacion.Controls.Add(divControlMenosUno)
 
                 Dim TextoEnmedio As HtmlGenericControl
                 TextoEnmedio = New HtmlGenericControl("span")
@@ -697,7 +697,7 @@ Public Class WFCalendario
                     Selectmes.Items.Add(Literal)
                 Next
                 Selectmes.Attributes("onchange") = "javascript:Carga_Fecha("""");"
-                SpanControlMenosUno.Controls.Add(Selectmes)
+                SpanNavegacion.Controls.Add(Selectmes)
 
                 Dim divControlMas1 As HtmlGenericControl = New HtmlGenericControl("span")
                 divControlMas1.Attributes("class") = " PWMiniButton "
@@ -706,7 +706,7 @@ Public Class WFCalendario
                 ControlMas1 = New HtmlImage
                 ControlMas1.Src = cAppIco.UrlIcoXNombre("calendario_siguiente.png", MiCom)
                 divControlMas1.Controls.Add(ControlMas1)
-                SpanControlMenosUno.Controls.Add(divControlMas1)
+                SpanNavegacion.Controls.Add(divControlMas1)
 
                 Dim TBoxanios As HtmlInputText
                 TBoxanios = New HtmlInputText()
@@ -718,7 +718,7 @@ Public Class WFCalendario
                 TBoxanios.Attributes("onchange") = "javascript:Carga_Fecha("""");"
                 TBoxanios.Attributes("onblur") = "javascript:Carga_Fecha("""");"
                 TBoxanios.Style.Item("display") = "none"
-                SpanControlMenosUno.Controls.Add(TBoxanios)
+                SpanNavegacion.Controls.Add(TBoxanios)
 
                 Dim Selectanios As HtmlSelect
                 Selectanios = New HtmlSelect()
@@ -738,7 +738,7 @@ Public Class WFCalendario
                                                      " } else { " & vbCrLf & _
                                                      " document.getElementById(""CalendarioCabeceraTituloANIO"").value=this.value; " & vbCrLf & _
                                                      " Carga_Fecha("""");}"
-                SpanControlMenosUno.Controls.Add(Selectanios)
+                SpanNavegacion.Controls.Add(Selectanios)
 
                 Dim SpanHoy As HtmlGenericControl = New HtmlGenericControl("span")
                 SpanHoy.ID = "CalendarioCabeceraVista_Hoy"
@@ -748,7 +748,7 @@ Public Class WFCalendario
                     "javascript:WFCalendario_call_Shrd_CargarCalendario(" & MiCalendario.Id & "," & MiCom.BaseDatos.Now.ToString("yyyyMMdd") & ",""" & aDay(MiCom) & """,""" & hoy.Day & """ );"
 
                 SpanHoy.InnerText = MiCom.GetWord("¬Hoy", Nothing)
-                SpanControlMenosUno.Controls.Add(SpanHoy)
+                SpanNavegacion.Controls.Add(SpanHoy)
 
                 Dim divControlButtons As New System.Web.UI.HtmlControls.HtmlGenericControl("span")
                 divControlButtons.ID = "CalendarioCabeceraButtons"
@@ -859,7 +859,7 @@ Public Class WFCalendario
             Dim Meses() As String
             Dim aindex As Integer
             Dim TD As HtmlGenericControl
-            Dim Cabecera As HtmlGenericControl
+            Dim Tabla As HtmlGenericControl
             Dim Cuerpo As HtmlGenericControl
             Dim TR As HtmlGenericControl
             Dim SpanDiasSeamana As HtmlGenericControl
@@ -871,7 +871,7 @@ Public Class WFCalendario
             Dim ConActividades As Boolean
             Dim DivMarco As HtmlGenericControl
             Dim tooltipString As String
-            Dim DivDiasSemana As HtmlGenericControl
+            Dim DivControl As HtmlGenericControl
 
             Try
 
@@ -890,19 +890,19 @@ Public Class WFCalendario
 
                 Meses = MiCom.GetWord("¬""Enero"",""Febrero"",""Marzo"",""Abril"",""Mayo"",""Junio"",""Julio"",""Agosto"",""Septiembre"",""Octubre"",""Noviembre"",""Diciembre""", Nothing).Replace("""", "").Split(",")
 
-                DivDiasSemana = New HtmlGenericControl("div")
-                DivDiasSemana.Attributes("class") = IIf(Me.YearView, " PWCalendarioMiniBloque YearView ", " PWCalendarioMiniBloque ")
-                DivDiasSemana.ID = "ControlCalendarioMini"
+                DivControl = New HtmlGenericControl("div")
+                DivControl.Attributes("class") = IIf(Me.YearView, " PWCalendarioMiniBloque YearView ", " PWCalendarioMiniBloque ")
+                DivControl.ID = "ControlCalendarioMini"
 
-                Cabecera = New HtmlGenericControl("table")
-                Cabecera.ID = "cMiniMes" & CType(IIf(Me.YearView, F.Month.ToString, String.Empty), String)
-                DivDiasSemana.Controls.Add(Cabecera)
+                Tabla = New HtmlGenericControl("table")
+                Tabla.ID = "cMiniMes" & CType(IIf(Me.YearView, F.Month.ToString, String.Empty), String)
+                DivControl.Controls.Add(Tabla)
 
                 Dim CabeceraThead As HtmlGenericControl = New HtmlGenericControl("thead")
                 Dim CabeceraThead_TR As HtmlGenericControl = New HtmlGenericControl("tr")
                 Dim CabeceraThead_TH As HtmlGenericControl = New HtmlGenericControl("th")
                 If Me.Nombre_Mes_Visible Then
-                    Cabecera.Controls.Add(CabeceraThead)
+                    Tabla.Controls.Add(CabeceraThead)
                     CabeceraThead.Controls.Add(CabeceraThead_TR)
                     CabeceraThead_TH.Attributes("colspan") = "" & 8
                     CabeceraThead_TH.Attributes("class") = " PWCalendarioMiniNombreMes "
@@ -911,7 +911,7 @@ Public Class WFCalendario
                 End If
 
                 CabeceraThead = New HtmlGenericControl("thead")
-                Cabecera.Controls.Add(CabeceraThead)
+                Tabla.Controls.Add(CabeceraThead)
                 CabeceraThead_TR = New HtmlGenericControl("tr")
                 CabeceraThead.Controls.Add(CabeceraThead_TR)
                 CabeceraThead_TH = New HtmlGenericControl("th")
@@ -929,7 +929,7 @@ Public Class WFCalendario
                 Next
 
                 Cuerpo = New HtmlGenericControl("tbody")
-                Cabecera.Controls.Add(Cuerpo)
+                Tabla.Controls.Add(Cuerpo)
                 aindex = 1
                 TR = New HtmlGenericControl("tr")
                 TR.ID = "cMiniWEEK" & aindex.ToString
@@ -993,7 +993,7 @@ Public Class WFCalendario
 
                     If hoy = F Then DivMarco.Attributes("class") &= "  PWCalendarioMiniDiaHoy "
 
-                    DivMarco.InnerText = CType(F.Day.ToString, String)
+                    DivMarco.InnerText = F.Day.ToString
 
                     If Not oColor Is Nothing AndAlso Not oColor.isNull Then
                         If Not IsNull(oColor.RGBFondo) Then DivMarco.Style.Item("background") = oColor.RGBFondo
@@ -1005,7 +1005,7 @@ Public Class WFCalendario
                     If F.DayOfWeek = DayOfWeek.Sunday Then Empezado = False
                 Loop
                 Cuerpo.Controls.Add(TR)
-                Return Control2HTML(DivDiasSemana)
+                Return Control2HTML(DivControl)
             Catch ex As Exception
                 Return ex.Message
             End Try
@@ -1191,7 +1191,7 @@ Public Class WFCalendario
             Dim primerDia As Date
             Dim ultimoDia As Date
             Dim aOtroMes As Date
-            Dim Tsalto As String
+            Dim Nombres As String
 
             Try
                 If IsNull(vista) Then vista = "month"
@@ -1215,14 +1215,14 @@ Public Class WFCalendario
                 retorno = retorno.Replace("[SUSTITUIR_DAYSELECTED]", actDate)
 
 
-                Tsalto = MiCom.GetWord("¬""Enero"",""Febrero"",""Marzo"",""Abril"",""Mayo"",""Junio"",""Julio"",""Agosto"",""Septiembre"",""Octubre"",""Noviembre"",""Diciembre""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
-                retorno = retorno.Replace("[SUSTITUIR_MONTHNAMES]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Ene"",""Feb"",""Mar"",""Abr"",""May"",""Jun"",""Jul"",""Ago"",""Sep"",""Oct"",""Nov"",""Dic""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
-                retorno = retorno.Replace("[SUSTITUIR_MONTHNAMESSHORT]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Domingo"",""Lunes"",""Martes"",""Miércoles"",""Jueves"",""Viernes"",""Sábado""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
-                retorno = retorno.Replace("[SUSTITUIR_DAYNAMES]", Tsalto)
-                Tsalto = MiCom.GetWord("¬""Dom"",""Lun"",""Mar"",""Mié"",""Jue"",""Vie"",""Sáb""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
-                retorno = retorno.Replace("[SUSTITUIR_DAYNAMESSHORT]", Tsalto)
+                Nombres = MiCom.GetWord("¬""Enero"",""Febrero"",""Marzo"",""Abril"",""Mayo"",""Junio"",""Julio"",""Agosto"",""Septiembre"",""Octubre"",""Noviembre"",""Diciembre""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
+                retorno = retorno.Replace("[SUSTITUIR_MONTHNAMES]", Nombres)
+                Nombres = MiCom.GetWord("¬""Ene"",""Feb"",""Mar"",""Abr"",""May"",""Jun"",""Jul"",""Ago"",""Sep"",""Oct"",""Nov"",""Dic""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
+                retorno = retorno.Replace("[SUSTITUIR_MONTHNAMESSHORT]", Nombres)
+                Nombres = MiCom.GetWord("¬""Domingo"",""Lunes"",""Martes"",""Miércoles"",""Jueves"",""Viernes"",""Sábado""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
+                retorno = retorno.Replace("[SUSTITUIR_DAYNAMES]", Nombres)
+                Nombres = MiCom.GetWord("¬""Dom"",""Lun"",""Mar"",""Mié"",""Jue"",""Vie"",""Sáb""", Nothing).Replace("'", "&Apostrofe&").Replace("""", "'").Replace("&Apostrofe&", "\'")
+                retorno = retorno.Replace("[SUSTITUIR_DAYNAMESSHORT]", Nombres)
 
                 retorno = retorno.Replace("[SUSTITUIR_LITERAL_HOY]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Hoy", Nothing)))
                 retorno = retorno.Replace("[SUSTITUIR_LITERAL_MES]", HttpUtility.JavaScriptStringEncode(MiCom.GetWord("¬Mes", Nothing)))
@@ -1235,12 +1235,12 @@ Public Class WFCalendario
                 retorno = retorno.Replace("[SUSTITUIR_DVISTA]", Dvista)
 
 
-                Dim PesoXAniadirEventos As Collection = MiCalendario.Filtros_Con_Permiso_Aniadir
+                Dim ColFiltrosquePuedenAniadirEventos As Collection = MiCalendario.Filtros_Con_Permiso_Aniadir
 
-                If PesoXAniadirEventos.Count > 1 Then
+                If ColFiltrosquePuedenAniadirEventos.Count > 1 Then
                     retorno = retorno.Replace("[SUSTITUIR_SELECTABLE]", "true")
                     retorno = retorno.Replace("[SUSTITUIR_SELECT]", jqueryFullCalendarSelect)
-                ElseIf PesoXAniadirEventos.Count = 1 Then
+                ElseIf ColFiltrosquePuedenAniadirEventos.Count = 1 Then
                     retorno = retorno.Replace("[SUSTITUIR_SELECTABLE]", "true")
                     retorno = retorno.Replace("[SUSTITUIR_SELECT]", jqueryFullCalendarSelectSinSeleccion)
                 Else
@@ -1295,8 +1295,7 @@ Public Class WFCalendario
 
 
                             laCadena = laCadena.Replace("[SUSTITUIR_DESCRIPTION]", HttpUtility.JavaScriptStringEncode(Descripcion.Replace("'", "[COMMILLA]")))
-                            Dim aux As String = p.Tooltip
-                            laCadena = laCadena.Replace("[SUSTITUIR_TOOLTIP]", HttpUtility.JavaScriptStringEncode(aux))
+                            laCadena = laCadena.Replace("[SUSTITUIR_TOOLTIP]", HttpUtility.JavaScriptStringEncode(p.Tooltip))
                             laCadena = laCadena.Replace("[SUSTITUIR_YEAR]", F.Year.ToString)
                             laCadena = laCadena.Replace("[SUSTITUIR_MONTH]", (F.Month - 1).ToString)
                             laCadena = laCadena.Replace("[SUSTITUIR_DAY]", F.Day.ToString)
