@@ -228,22 +228,22 @@ Public Class WFPrimerVistazoForm
     End Property
 
     Public Sub CargarTituloDeLaPagina()
-        Dim unIdioma As String = String.Empty
-        Dim dlNameDecode As String = "¬Primer vistazo"
+        Dim TextoMenu As String = String.Empty
+        Dim TextoPagina As String = "¬Primer vistazo"
         Dim pRepositorio As cRepositorio
         '
         pRepositorio = pAux.pb_Com.RepositorioXId(ParamIdRep, Nothing)
         If pRepositorio IsNot Nothing Then
-            unIdioma = pRepositorio.TituloExtendido
-            dlNameDecode = pRepositorio.Nombre
+            TextoMenu = pRepositorio.TituloExtendido
+            TextoPagina = pRepositorio.Nombre
         End If
 
         Dim _Icono As String = String.Empty
         Dim TituloMenu As String = String.Empty
         Dim TituloPagina As String = String.Empty
         '
-        cUtilCaracteresEspeciales.Grupo_Icono_Idioma(cCom, unIdioma, _Icono, TituloMenu)
-        cUtilCaracteresEspeciales.Grupo_Icono_Idioma(cCom, dlNameDecode, _Icono, TituloPagina)
+        cUtilCaracteresEspeciales.Grupo_Icono_Idioma(cCom, TextoMenu, _Icono, TituloMenu)
+        cUtilCaracteresEspeciales.Grupo_Icono_Idioma(cCom, TextoPagina, _Icono, TituloPagina)
         '
         Me.Header.Title = cUtilMisc.CalcularTituloDePagina(cCom, TituloPagina)
         '
@@ -475,8 +475,8 @@ Public Class WFPrimerVistazoForm
     End Sub
 
     Private Sub CargarRamasHijas(ByRef CarpetaPadre As cPrimerVistazoCarpeta, ByRef PNode As cMemoriaNodoPrimervistazo)
-        ' Any exception ends the walk of this folder with no log or alert. Siblings already added
-        ' stay, and the rest of the tree still loads.
+        ' Any exception ends the walk of this folder and is logged and alerted. Siblings already
+        ' added stay, and the rest of the tree still loads.
         Try
             If CarpetaPadre Is Nothing Then Exit Sub
             '
@@ -801,11 +801,11 @@ Public Class WFPrimerVistazoForm
     End Sub
 
     Private Sub ActualizarAgrupaciones(ByRef aNNew As cMemoriaNodoPrimervistazo, ByRef MemArbolCollection As Collection)
-        Dim PshChave As _Apunte.cPrimerVistazoItem
+        Dim ItemDelNodo As _Apunte.cPrimerVistazoItem
         If pAux.ArbolCollection.Contains(aNNew.Clave) And ((MemArbolCollection.Contains(aNNew.Clave))) Then
-            PshChave = MemArbolCollection(aNNew.Clave)
-            If TypeOf (PshChave) Is cPrimerVistazoAtributo Then
-                Dim f As cPrimerVistazoAtributo = PshChave
+            ItemDelNodo = MemArbolCollection(aNNew.Clave)
+            If TypeOf (ItemDelNodo) Is cPrimerVistazoAtributo Then
+                Dim f As cPrimerVistazoAtributo = ItemDelNodo
                 If f.RealizadaAgrupacion Then Call cPrimervistazo2Tool.CargarAgrupacionesSegunNodo(aNNew, pAux_CONFIG_ARBOL_MAXCHAR_LINEA, pAux.ArbolCollection, pAux.pArbolPrimerVistazo, Nothing)
             End If
         End If
