@@ -105,10 +105,10 @@ Partial Class Default2
         Me.BarraPrincipal.PintarTabs_(False, String.Empty)
 
         Dim sTEXTO As String = pCom.GetWord("¬Acerca de")
-        Dim GRUPO As String = String.Empty
         Dim ICONO As String = String.Empty
-        _Apunte.cUtilCaracteresEspeciales.Grupo_Icono_Idioma(pCom, sTEXTO, GRUPO, ICONO)
-        Me.Header.Title = ICONO
+        Dim TITULO As String = String.Empty
+        _Apunte.cUtilCaracteresEspeciales.Grupo_Icono_Idioma(pCom, sTEXTO, ICONO, TITULO)
+        Me.Header.Title = TITULO
 
     End Sub
 
